@@ -484,14 +484,14 @@ Partial Friend Class Form1
         Delim = " ," & ControlChars.Tab.ToString
         pos = File.IndexOf(":"c) + 1
         If pos = 0 Then
-            pos = File.IndexOf("\\") + 1
+            pos = File.IndexOf(IO.Path.DirectorySeparatorChar) + 1
         End If
 
         ' This leaves posB at the 1-based start of the file name. Example: C:\data\x.txt gives
         ' posB 9, so OutFileRoot is x.txt and InPath is C:\data\.
         Do While (pos > 0)
             posB = pos + 1
-            pos = InStr(posB, File, "\", CompareMethod.Binary)
+            pos = InStr(posB, File, IO.Path.DirectorySeparatorChar, CompareMethod.Binary)
         Loop
         OutFileRoot = File.Substring(Math.Max(posB - 1, 0))
         InPath = funLeft(File, posB - 1)

@@ -560,4 +560,93 @@ Partial Class Form1
         sngAlpha = sngYCV - sngBeta * sngXCV
 
     End Sub 'Regress
+
+    ''' <summary>
+    ''' Correlation of Xseries with Yseries over periods 1 to N, leaving out periods where
+    ''' Xseries is 0 (missing).
+    ''' </summary>
+    Function Corr(ByVal N As Short) As Single
+        Dim P As Short
+        Dim Cnt, Sx, Sy, Sxx, Syy, Sxy As Double
+        For P = 1 To N
+            If Xseries(P) <> 0 Then
+                Cnt = Cnt + 1
+                Sx = Sx + Xseries(P)
+                Sy = Sy + Yseries(P)
+                Sxx = Sxx + Xseries(P) ^ 2
+                Syy = Syy + Yseries(P) ^ 2
+                Sxy = Sxy + Xseries(P) * Yseries(P)
+            End If
+        Next P
+        Corr = (Sxy - Sx * Sy / Cnt) / Sqrt((Sxx - Sx ^ 2 / Cnt) * (Syy - Sy ^ 2 / Cnt))
+    End Function
+
+    ''' <summary>
+    ''' Reliability: the correlation of the forward and backward series over all periods.
+    ''' </summary>
+    Function fnFrontBack() As Single
+        Dim P As Short
+        ReDim Xseries(Nperiods)
+        ReDim Yseries(Nperiods)
+        For P = 1 To Nperiods
+            Xseries(P) = Mood(1, P)
+            Yseries(P) = Mood(2, P)
+        Next P
+        fnFrontBack = Corr(Nperiods)
+    End Function
+
+    ''' <summary>
+    ''' Simple exponential smoothing of Mood(Fb, P) in the sweep's direction. The constant is the
+    ''' one of 0.01, 0.02 ... 1 with the smallest sum of squared one-step errors, and is handed
+    ''' back through AlphaOut.
+    ''' </summary>
+    Sub Esmooth(ByRef AlphaOut As Single)
+        Dim K, P, First, Last, Dir As Short
+        Dim A, S, E, SSE, BestSSE As Single
+        If Fb = 1 Then First = 1 : Last = Nperiods : Dir = 1 Else First = Nperiods : Last = 1 : Dir = -1
+        BestSSE = -1
+        For K = 1 To 100
+            A = K / 100
+            S = Mood(Fb, First)
+            SSE = 0
+            For P = First + Dir To Last Step Dir
+                E = Mood(Fb, P) - S
+                SSE = SSE + E ^ 2
+                S = S + A * E
+            Next P
+            If BestSSE < 0 Or SSE < BestSSE Then BestSSE = SSE : AlphaOut = A
+        Next K
+        S = Mood(Fb, First)
+        For P = First + Dir To Last Step Dir
+            S = S + AlphaOut * (Mood(Fb, P) - S)
+            Mood(Fb, P) = S
+        Next P
+    End Sub
+
+    ''' <summary>
+    ''' Turns each item's loadings R(1, V), R(2, V) by the whole-degree angle that gives the
+    ''' economic items (EcoSocVar = 1) the largest mean squared loading on dimension 1, and prints
+    ''' the turned loadings to the log.
+    ''' </summary>
+    Sub Rotate2()
+        Dim Deg As Short
+        Dim Rad, Ssq, Best, R1 As Single
+        Best = -1
+        For Deg = 0 To 179
+            Rad = Deg * PI / 180
+            Ssq = 0
+            For V = 1 To NVar
+                If EcoSocVar(V) = 1 Then Ssq = Ssq + (R(1, V) * Cos(Rad) + R(2, V) * Sin(Rad)) ^ 2
+            Next V
+            If Ssq > Best Then Best = Ssq : Degrees = Deg
+        Next Deg
+        Rad = Degrees * PI / 180
+        PrintLine(1, vbCrLf & "Rotated Loadings: " & Degrees & " Degrees")
+        For V = 1 To NVar
+            R1 = R(1, V) * Cos(Rad) + R(2, V) * Sin(Rad)
+            R(2, V) = R(2, V) * Cos(Rad) - R(1, V) * Sin(Rad)
+            R(1, V) = R1
+            PrintLine(1, String.Format("{0,5:###} {1,12}{2,9:##.000}{3,9:##.000}", V, Vl(V), R(1, V), R(2, V)))
+        Next V
+    End Sub
 End Class
