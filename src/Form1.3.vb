@@ -173,7 +173,7 @@ Partial Friend Class Form1
 					Environment.Exit(0)
 				End If
 
-				LibPct = Mid(LineIn, b + 1, c - b)
+				LibPct = Mid(LineIn, b + 1, c - b - 1)
 				Dim dt As DateTime = Date.Parse(strPer)
 				' Dates are kept as whole OLE Automation day serials, so MinDate and MaxDate
 				' compare as integers and BeginEnd can turn them back with Date.FromOADate.
@@ -198,6 +198,7 @@ Partial Friend Class Form1
 			End If
 		Loop
 		FileClose(1)
+		HeadLine = Blank
 		lblCount.Text = Str(RecordCount) & " Cases"
 		lblCount.BackColor = System.Drawing.SystemColors.Control
 

@@ -441,7 +441,7 @@ Partial Friend Class Form1
             If NextSkip = Len(QString) Then
                 Ncases(J) = 0
             Else
-                Ncases(J) = CInt(funRight(QString, NextSkip))
+                Ncases(J) = CInt(Mid(QString, NextSkip + 1))
             End If
             ' A line ending right after the third delimiter, or a count of 0, gets 1000 cases.
             If (Ncases(J) = 0) Then : Ncases(J) = 1000 'default number of cases 

@@ -117,9 +117,10 @@ Module Globals
                     DaysInMonth(Mon) = 31
             End Select
         Next
-        Days = (year - 1900) * 365
-        ' Adds one leap day per fourth year from 1904. For example, 1 Jan 1905 is 5*365 + 1 + 1 =
-        ' 1827.
+        ' OLE date serials count 1 Jan 1900 as day 2, so one day is added to the count.
+        Days = (year - 1900) * 365 + 1
+        ' Adds one leap day per fourth year from 1904. For example, 1 Jan 1905 is 5*365 + 1 + 1 + 1
+        ' = 1828.
         Days = Days + (year - 1 - 1900) \ 4
         For Mon = 2 To month
             Days = Days + DaysInMonth(Mon - 1)
