@@ -568,11 +568,11 @@ Partial Friend Class Form1
 
     Private Sub chkEccentric_CheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkEccentric.CheckStateChanged
 
-        Dim Read_Zero As Boolean = CBool(IIf(chkEccentric.CheckState = System.Windows.Forms.CheckState.Checked, True, False))
+        Q3toQ3 = CBool(IIf(chkEccentric.CheckState = System.Windows.Forms.CheckState.Checked, True, False))
     End Sub
 
 
-    Private Sub chkSmoothing_CheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkSmoothing.CheckStateChanged
+    Private Sub chkSmoothing_CheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkSmoothing.CheckStateChanged, chkSmoothing.CheckedChanged
         Smooth = CStr(IIf(chkSmoothing.CheckState = System.Windows.Forms.CheckState.Checked, "Y", "N"))
     End Sub
     Public Function ToDoubleSafe(ByVal value As String) As Double

@@ -126,8 +126,8 @@ Partial Friend Class Form1
 							gr.DrawString("Backward", fntFont, drawBrush, DPointF)
 							X1 = X - 130
 							Y1 = YT - 40
-							gr.DrawLine(Pens.Red, X1, Y1, X1 + 25, Y1)
-							gr.DrawLine(Pens.Blue, X1, Y1 + 15, X1 + 25, Y1 + 15)
+							gr.DrawLine(Pens.Blue, X1, Y1, X1 + 25, Y1)
+							gr.DrawLine(Pens.Red, X1, Y1 + 15, X1 + 25, Y1 + 15)
 							DescDone = True
 						End If
 						If AggInterval <> "D" Then

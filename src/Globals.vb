@@ -53,15 +53,15 @@ Module Globals
     Public F62 As String = "##0.00"
 
     Public Function FindPer(ByVal DateSerial As Single) As Integer
-        If Q3toQ3 Then
-            Eccentric()
-        End If
         ' CInt rounds the serial to a whole day before conversion. Yr, Mo, Dy and Qu are module
         ' fields, overwritten on every call.
         Dim TheDate As Date = Date.FromOADate(CInt(DateSerial))
         Yr = TheDate.Year
         Mo = TheDate.Month
         Dy = TheDate.Day
+        If Q3toQ3 Then
+            Eccentric()
+        End If
         ' Months 1-3 give quarter 1, and month 11 gives (10 \ 3) + 1 = 4.
         Qu = (Mo - 1) \ 3 + 1
         Dim PerInYear As Short
