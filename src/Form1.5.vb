@@ -222,10 +222,6 @@ Partial Friend Class Form1
             ReDim RawValues(TVar)
             ReDim MaxLength(TVar)
             ReDim ColLabel(TVar)
-            ReDim Vl(Jump)
-            ReDim sngDate(Jump)
-            ReDim Index(Jump)
-            ReDim Ncases(Jump)
 
             '  read labels
             QString = ReadBytesToString(ColNameSize, br)
