@@ -87,28 +87,46 @@ Module App
         Return p
     End Function
 
-    ''' <summary>Waits for the estimate, then OK, the message naming the output files, and the end.</summary>
+    ''' <summary>
+    ''' Waits for the estimate, going on to a second dimension when asked, then OK, the message
+    ''' naming the output files, and the end.
+    ''' </summary>
     Sub Finish(p As Process)
-        WaitWindow("Execution Completed for Dimension")
+        WaitWindow("Execution Completed for Dimension|^First Dimension Solution$")
+        If Shows("^First Dimension Solution$") Then
+            Keys("Return")
+            WaitWindow("Execution Completed for Dimension 2")
+        End If
         Click("OK")
         WaitWindow("^Wcalc6$")
         Keys("Return")
         If Not p.WaitForExit(60000) Then Throw New TimeoutException("Wcalc6 did not end")
     End Sub
 
-    ''' <summary>Runs the file with the chosen period and the default options; returns the .log.</summary>
-    Function Run(file As String, Optional period As String = "Annual", Optional options As Action = Nothing) As String
+    ''' <summary>Starts the program on the file and takes the steps; ends it if they do not.</summary>
+    Sub Drive(file As String, steps As Action(Of Process))
         Using p = Start(file)
             Try
-                Click(period)
-                Click("Select")
-                If options IsNot Nothing Then options()
-                Click("OK")
-                Finish(p)
+                steps(p)
             Finally
                 If Not p.HasExited Then p.Kill()
             End Try
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Runs the file: the steps before the period is chosen, the period, Select, the options, OK.
+    ''' Returns the .log.
+    ''' </summary>
+    Function Run(file As String, Optional period As String = "Annual", Optional options As Action = Nothing, Optional before As Action = Nothing) As String
+        Drive(file, Sub(p)
+                        If before IsNot Nothing Then before()
+                        Click(period)
+                        Click("Select")
+                        If options IsNot Nothing Then options()
+                        Click("OK")
+                        Finish(p)
+                    End Sub)
         Return Output(file, ".log")
     End Function
 

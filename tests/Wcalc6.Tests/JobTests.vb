@@ -6,14 +6,10 @@ Public Class JobTests
 
     <Fact>
     Public Sub StartShowsTheCaseCountOfATextFile()
-        Using p = Start(Input("mood.txt", Trend(",", True)))
-            Try
-                WaitWindow("^Select$")
-                Assert.True(Shows("^ 48 Cases$"))
-            Finally
-                p.Kill()
-            End Try
-        End Using
+        Drive(Input("mood.txt", Trend(",", True)), Sub(p)
+                                                       WaitWindow("^Select$")
+                                                       Assert.True(Shows("^ 48 Cases$"))
+                                                   End Sub)
     End Sub
 
     <Fact>
@@ -32,6 +28,15 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub FirstLineWithTooFewDelimitersEndsTheRead()
+        Drive(Input("bad.txt", {"guns,2000-03-15,50", "tax,2000-03-15,40,100"}), Sub(p)
+                                                                                     WaitWindow("^Read error in Module PreRead$")
+                                                                                     Keys("Return")
+                                                                                     Assert.True(p.WaitForExit(30000))
+                                                                                 End Sub)
+    End Sub
+
+    <Fact>
     Public Sub DtaReleasesReadAlike()
         Dim csv As New List(Of String)
         For Each release As String In {"q114.dta", "q117.dta", "q118.dta"}
@@ -47,24 +52,16 @@ Public Class JobTests
 
     <Fact>
     Public Sub DtaColumnsNamedOtherwiseAreTypedByNumber()
-        Dim file = Input("cols.dta")
-        Using p = Start(file)
-            Try
-                Dim roles = {"VARIABLE", "DATE", "VALUE", "N"}
-                For k As Integer = 0 To 3
-                    WaitWindow("column label for " & roles(k) & "\.")
-                    TypeText(CStr(k + 1))
-                    Keys("Return")
-                    WaitGone("column label for " & roles(k) & "\.")
-                Next
-                Click("Select")
-                Click("OK")
-                Finish(p)
-            Finally
-                If Not p.HasExited Then p.Kill()
-            End Try
-        End Using
-        Assert.Contains("40 records after date scan", Output(file, ".log"))
+        Dim log = Run(Input("cols.dta"), before:=Sub()
+                                                     Dim roles = {"VARIABLE", "DATE", "VALUE", "N"}
+                                                     For k As Integer = 0 To 3
+                                                         WaitWindow("column label for " & roles(k) & "\.")
+                                                         TypeText(CStr(k + 1))
+                                                         Keys("Return")
+                                                         WaitGone("column label for " & roles(k) & "\.")
+                                                     Next
+                                                 End Sub)
+        Assert.Contains("40 records after date scan", log)
     End Sub
 
     <Fact>
@@ -73,47 +70,26 @@ Public Class JobTests
         Dim bytes = IO.File.ReadAllBytes(file)
         BitConverter.GetBytes(99999999).CopyTo(bytes, 6)
         IO.File.WriteAllBytes(file, bytes)
-        Using p = Start(file)
-            Try
-                WaitWindow("^Wcalc6$")
-                Keys("Return")
-                WaitWindow("^Select$")
-                Assert.False(Shows("Cases"))
-            Finally
-                p.Kill()
-            End Try
-        End Using
+        Drive(file, Sub(p)
+                        WaitWindow("^Wcalc6$")
+                        Keys("Return")
+                        WaitWindow("^Select$")
+                        Assert.False(Shows("Cases"))
+                    End Sub)
     End Sub
 
-    ''' <summary>Runs the query on the .dta file; returns the .log.</summary>
-    Private Function Query(release As String, condition As String, Optional refused As Boolean = False) As String
-        Dim file = Input(release)
-        Using p = Start(file)
-            Try
-                Click("Query Subtopics")
-                WaitWindow("Specify a condition")
-                TypeText(condition)
-                Keys("Return")
-                WaitGone("Specify a condition")
-                If refused Then
-                    WaitWindow("^Wcalc6$")
-                    Keys("Return")
-                Else
-                    WaitWindow("records after query$")
-                End If
-                Click("Select")
-                Click("OK")
-                Finish(p)
-            Finally
-                If Not p.HasExited Then p.Kill()
-            End Try
-        End Using
-        Return Output(file, ".log")
-    End Function
+    ''' <summary>Types the condition into the query box; waits for the box to close.</summary>
+    Private Sub Ask(condition As String)
+        Click("Query Subtopics")
+        WaitWindow("Specify a condition")
+        TypeText(condition)
+        Keys("Return")
+        WaitGone("Specify a condition")
+    End Sub
 
     <Fact>
     Public Sub QueryOnAnOlderDtaKeepsTheSelectedRecords()
-        Dim log = Query("q114.dta", "topic=1 and subtopic<3")
+        Dim log = Run(Input("q114.dta"), before:=Sub() Ask("topic=1 and subtopic<3"))
         Assert.Contains("Query Specification: TOPIC=1 AND SUBTOPIC<3", log)
         Assert.Contains("16 records after query", log)
         Assert.Contains("Period: 2001 to 2008, 8 Time Points", log)
@@ -125,47 +101,30 @@ Public Class JobTests
     <InlineData("subtopic<=1", 16, 2)>
     <InlineData("topic>1 and subtopic>3", 8, 1)>
     Public Sub QueryOperatorsSelect(condition As String, records As Integer, series As Integer)
-        Dim log = Query("q118.dta", condition)
+        Dim log = Run(Input("q118.dta"), before:=Sub() Ask(condition))
         Assert.Contains(records & " records after query", log)
         Assert.Contains("Number of Series: " & series, log)
     End Sub
 
     <Fact>
     Public Sub QueryWithoutOperatorIsRefusedAndAllRecordsStay()
-        Dim log = Query("q117.dta", "topic", refused:=True)
+        Dim log = Run(Input("q117.dta"), before:=Sub()
+                                                     Ask("topic")
+                                                     WaitWindow("^Wcalc6$")
+                                                     Keys("Return")
+                                                 End Sub)
         Assert.DoesNotContain("records after query", log)
         Assert.Contains("40 records after date scan", log)
     End Sub
 
     <Fact>
     Public Sub QueryThatKeepsNothingSaysSo()
-        Using p = Start(Input("q117.dta"))
-            Try
-                Click("Query Subtopics")
-                WaitWindow("Specify a condition")
-                TypeText("topic>5")
-                Keys("Return")
-                WaitGone("Specify a condition")
-                WaitWindow("^Wcalc6$")
-                Keys("Return")
-                WaitWindow("^0 records after query$")
-            Finally
-                p.Kill()
-            End Try
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub FirstLineWithTooFewDelimitersEndsTheRead()
-        Using p = Start(Input("bad.txt", {"guns,2000-03-15,50", "tax,2000-03-15,40,100"}))
-            Try
-                WaitWindow("^Read error in Module PreRead$")
-                Keys("Return")
-                Assert.True(p.WaitForExit(30000))
-            Finally
-                If Not p.HasExited Then p.Kill()
-            End Try
-        End Using
+        Drive(Input("q117.dta"), Sub(p)
+                                     Ask("topic>5")
+                                     WaitWindow("^Wcalc6$")
+                                     Keys("Return")
+                                     WaitWindow("^0 records after query$")
+                                 End Sub)
     End Sub
 
     <Theory>
@@ -223,19 +182,7 @@ Public Class JobTests
     <Fact>
     Public Sub TwoDimensionsAreEstimated()
         Dim file = Input("mood.txt", Trend(",", True))
-        Using p = Start(file)
-            Try
-                Click("Select")
-                Click("2")
-                Click("OK")
-                WaitWindow("^First Dimension Solution$")
-                Keys("Return")
-                Finish(p)
-            Finally
-                If Not p.HasExited Then p.Kill()
-            End Try
-        End Using
-        Dim log = Output(file, ".log")
+        Dim log = Run(file, options:=Sub() Click("2"))
         Assert.Contains("Iteration History: Dimension 2", log)
         Assert.Contains("Dimension 2 Information", log)
         Assert.Matches("guns +8 +\.9\d\d +-?\.\d{3} ", log)
@@ -286,16 +233,12 @@ Public Class JobTests
     <Fact>
     Public Sub GraphLegendNamesEachLinesColour()
         Dim shot = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".png")
-        Using p = Start(Input("mood.txt", Trend(",", True)))
-            Try
-                Click("Select")
-                Click("OK")
-                WaitWindow("Execution Completed for Dimension")
-                Tool("import", "-window " & WaitWindow("^WinCalc$") & " png:" & shot)
-            Finally
-                p.Kill()
-            End Try
-        End Using
+        Drive(Input("mood.txt", Trend(",", True)), Sub(p)
+                                                       Click("Select")
+                                                       Click("OK")
+                                                       WaitWindow("Execution Completed for Dimension")
+                                                       Tool("import", "-window " & WaitWindow("^WinCalc$") & " png:" & shot)
+                                                   End Sub)
         Using image As New Bitmap(shot)
             ' "Forward" stands above "Backward"; their sample lines are at y 410 and 425.
             Assert.Equal(Color.Blue.ToArgb(), image.GetPixel(355, 410).ToArgb())
@@ -315,15 +258,11 @@ Public Class JobTests
     <Fact>
     Public Sub CancelEndsTheProgramWithoutOutput()
         Dim file = Input("mood.txt", Trend(",", True))
-        Using p = Start(file)
-            Try
-                Click("Select")
-                Click("Cancel")
-                Assert.True(p.WaitForExit(30000))
-            Finally
-                If Not p.HasExited Then p.Kill()
-            End Try
-        End Using
+        Drive(file, Sub(p)
+                        Click("Select")
+                        Click("Cancel")
+                        Assert.True(p.WaitForExit(30000))
+                    End Sub)
         Assert.False(IO.File.Exists(IO.Path.Combine(IO.Path.GetDirectoryName(file), "out.log")))
     End Sub
 End Class
