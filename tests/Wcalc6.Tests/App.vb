@@ -75,15 +75,20 @@ Module App
         Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Wcalc6.exe")
         Dim info As New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False, .WorkingDirectory = IO.Path.GetDirectoryName(file)}
         Dim p = Process.Start(info)
-        WaitWindow("^Open$")
-        TypeText(file)
-        If file.EndsWith(".txt") Then Keys("Tab Down")
-        Keys("Return")
-        WaitWindow("^Enter Output File Name Root$")
-        Keys("ctrl+a")
-        TypeText("out")
-        Keys("Return")
-        WaitGone("^Enter Output File Name Root$")
+        Try
+            WaitWindow("^Open$")
+            TypeText(file)
+            If file.EndsWith(".txt") Then Keys("Tab Down")
+            Keys("Return")
+            WaitWindow("^Enter Output File Name Root$")
+            Keys("ctrl+a")
+            TypeText("out")
+            Keys("Return")
+            WaitGone("^Enter Output File Name Root$")
+        Catch
+            If Not p.HasExited Then p.Kill()
+            Throw
+        End Try
         Return p
     End Function
 
