@@ -73,8 +73,15 @@ Module App
     ''' </summary>
     Function Start(file As String) As Process
         Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Wcalc6.exe")
-        Dim info As New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False, .WorkingDirectory = IO.Path.GetDirectoryName(file)}
+        Dim info As New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False, .WorkingDirectory = IO.Path.GetDirectoryName(file),
+            .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Dim said As New Text.StringBuilder
         Dim p = Process.Start(info)
+        ' Mono's messages are read as they come, so a full pipe never stops the program.
+        AddHandler p.OutputDataReceived, Sub(sender, e) said.AppendLine(e.Data)
+        AddHandler p.ErrorDataReceived, Sub(sender, e) said.AppendLine(e.Data)
+        p.BeginOutputReadLine()
+        p.BeginErrorReadLine()
         Try
             WaitWindow("^Open$")
             TypeText(file)
@@ -85,9 +92,9 @@ Module App
             TypeText("out")
             Keys("Return")
             WaitGone("^Enter Output File Name Root$")
-        Catch
+        Catch ex As TimeoutException
             If Not p.HasExited Then p.Kill()
-            Throw
+            Throw New TimeoutException(ex.Message & "; the program said: " & said.ToString(), ex)
         End Try
         Return p
     End Function
