@@ -24,9 +24,11 @@ Module App
         Do
             Dim ids = Tool("xdotool", "search --onlyvisible --name """ & pattern & """").Trim()
             If ids <> "" Then
-                ' Gives the new window time to take the keyboard focus.
+                ' With no window manager the keys go to the window under the pointer.
+                Dim id = ids.Split(ControlChars.Lf)(0)
+                Tool("xdotool", "mousemove --window " & id & " 1 1")
                 Threading.Thread.Sleep(300)
-                Return ids.Split(ControlChars.Lf)(0)
+                Return id
             End If
             If DateTime.Now > until Then Throw New TimeoutException("No window " & pattern)
             Threading.Thread.Sleep(200)
