@@ -62,7 +62,7 @@ Partial Friend Class Form1
         Dim Temp() As Byte
 
         Try
-            BinRead = New BinaryReader(DirectCast(New FileStream(InFile, FileMode.Open), Stream))
+            BinRead = New BinaryReader(DirectCast(New FileStream(InFile, FileMode.Open, FileAccess.Read), Stream))
         Catch IOExcep As System.IO.IOException
             MsgBox(IOExcep.Message & "cannot open file")
             Exit Sub
@@ -81,7 +81,7 @@ Partial Friend Class Form1
         If StRelease > 107 Then L1 = 81 Else L1 = 32
         If StRelease > 107 Then K1 = 33 Else K1 = 9
         If StRelease > 107 Then NFmt = 33 Else NFmt = 9
-        Nbytes = 81
+        If StRelease > 107 Then Nbytes = 81 Else Nbytes = 32
         If StRelease < 117 Then
             FileSize = BinRead.ReadByte
             ByteOrder = BinRead.ReadByte
@@ -185,7 +185,8 @@ Partial Friend Class Form1
                 J1 = Ch8 * 256 + Ch1
                 Select Case J1
                     ' Codes up to 2045 are string widths. Storing the width in MaxLength lets the
-                    ' row loop read that many bytes through its Case Else branch.
+                    ' row loop read that many bytes through its Case Else branch; a strL cell is an
+                    ' 8-byte reference.
                     Case Is <= 2045
                         LabTypList(K2) = J1
                         MaxLength(K2) = J1
@@ -193,6 +194,7 @@ Partial Friend Class Form1
                         Select Case J1
                             Case 32768
                                 LabTypList(K2) = "strL"
+                                MaxLength(K2) = 8
                             Case 65526
                                 LabTypList(K2) = "d"
                             Case 65527
@@ -326,12 +328,15 @@ Partial Friend Class Form1
                 For J = 1 To NVar
                     strTEMP = strTEMP & vbNewLine & CStr(J) & "  " & ColLabel(J)
                 Next J
-                strExit = InputBox(strTEMP, "Column Headers")
-                'Did the user cancel.
-                If Len(strExit) = 0 Then
-                    End
-                End If
-                ' The typed text is converted implicitly to Short.
+                ' Anything but a number is asked for again.
+                Do
+                    strExit = InputBox(strTEMP, "Column Headers")
+                    'Did the user cancel.
+                    If Len(strExit) = 0 Then
+                        End
+                    End If
+                Loop Until IsNumeric(strExit)
+                ' The typed number is converted implicitly to Short.
                 K2 = strExit
                 Select Case ColNo
                     Case 1 : VarnameCol = K2
@@ -395,22 +400,22 @@ Partial Friend Class Form1
         For J2 = 1 To I
             For J = 1 To NVar      'Loop through each column
                 Select Case LabTypList(J)
-                    Case "b"
-                        Ch = BinRead.ReadByte
+                    Case "b"        'Byte, 1 byte, signed
+                        I16 = BinRead.ReadSByte
                         L = L + 1
                         ' The first matching Case wins. A column chosen for both value and case
                         ' count fills only Index.
                         Select Case J
                             Case ValueCol
-                                Index(J2) = Ch
+                                Index(J2) = I16
                             Case NcasesCol
-                                Select Case Ch
+                                Select Case I16
                                     Case 0
                                         ' A case count of 0 is stored as 1000, in every numeric
                                         ' type.
                                         Ncases(J2) = 1000
                                     Case Else
-                                        Ncases(J2) = Ch
+                                        Ncases(J2) = I16
                                 End Select
                         End Select
                     ' A byte column fills only the value or case count; dates are taken only from

@@ -7,7 +7,7 @@ Partial Friend Class Form1
     Sub QueryDta(ByVal InFile As String, ByVal Ncond As Short)
         Dim br As BinaryReader
         Try
-            br = New BinaryReader(New FileStream(InFile, FileMode.Open))
+            br = New BinaryReader(New FileStream(InFile, FileMode.Open, FileAccess.Read))
         Catch ioex As System.IO.IOException
             MsgBox(ioex.Message + "cannot open file")
             Exit Sub
@@ -31,7 +31,7 @@ Partial Friend Class Form1
         Dim strTest As String = ""
         ReDim Valu(15)
         Dim BinTimeStamp As String
-        Dim a As Byte, b As Short
+        Dim a As SByte, b As Short
         Dim MinLength As Short
         Dim VPLength As Short
         Dim LowerVarLim As Short, UpperVarLim As Short
@@ -69,6 +69,7 @@ Partial Friend Class Form1
             UpperVarLim = 9
         End If
         Dim ColNameSize As Short = 81
+        If StRelease < 108 Then ColNameSize = 32
 
         If StRelease < 117 Then
 
@@ -167,7 +168,7 @@ Partial Friend Class Form1
                 S1 = br.ReadByte : S2 = br.ReadByte
                 ' The type code is 2 bytes with the low byte first. For example, S1 = 246 and S2 =
                 ' 255 give 65526, which is "d". Codes up to 2045 are fixed string widths, and
-                ' MaxLength lets the data loop skip that many bytes.
+                ' MaxLength lets the data loop skip that many bytes, 8 for a strL reference.
                 StLon = S2 * 256 + S1
 
                 Select Case StLon
@@ -176,6 +177,7 @@ Partial Friend Class Form1
                         MaxLength(J1) = StLon
                     Case 32768
                         RawValues(J1) = "strL"
+                        MaxLength(J1) = 8
                     Case 65526
                         RawValues(J1) = "d"
                     Case 65527
@@ -225,8 +227,8 @@ Partial Friend Class Form1
 
             '  read labels
             QString = ReadBytesToString(ColNameSize, br)
-            ' The data label takes ColNameSize (81) bytes. The timestamp takes 18 bytes, and only
-            ' from release 105.
+            ' The data label takes ColNameSize (81, or 32 before release 108) bytes. The timestamp
+            ' takes 18 bytes, and only from release 105.
             Offset1 = Offset1 + ColNameSize
             If StRelease > 104 Then
                 BinTimeStamp = ReadBytesToString(18, br)
@@ -333,7 +335,7 @@ Partial Friend Class Form1
             For J = 1 To NVar
                 QString = RawValues(J)
                 If (QString = "b") Then
-                    a = br.ReadByte : Offset1 = Offset1 + 1
+                    a = br.ReadSByte : Offset1 = Offset1 + 1
                     For K = 1 To Ncond ' extract condition variable values
                         If (CondVar(K) = J) Then : Skip = Skip + 1 : Qhold(Skip, Obs) = a : Exit For
                         End If

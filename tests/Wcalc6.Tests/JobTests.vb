@@ -39,7 +39,8 @@ Public Class JobTests
     <Fact>
     Public Sub DtaReleasesReadAlike()
         Dim csv As New List(Of String)
-        For Each release As String In {"q114.dta", "q117.dta", "q118.dta"}
+        ' q105 has a shorter data label; q118 has a strL column.
+        For Each release As String In {"q105.dta", "q114.dta", "q117.dta", "q118.dta"}
             Dim file = Input(release)
             Dim log = Run(file)
             Assert.Contains("40 records after date scan", log)
@@ -48,12 +49,32 @@ Public Class JobTests
         Next
         Assert.Equal(csv(0), csv(1))
         Assert.Equal(csv(0), csv(2))
+        Assert.Equal(csv(0), csv(3))
+    End Sub
+
+    <Fact>
+    Public Sub ReadOnlyDtaIsRead()
+        Dim file = Input("q114.dta")
+        ' Immutable, so that even root may not open it for writing.
+        Tool("chattr", "+i " & file)
+        Try
+            Assert.Contains("40 records after date scan", Run(file))
+        Finally
+            Tool("chattr", "-i " & file)
+        End Try
     End Sub
 
     <Fact>
     Public Sub DtaColumnsNamedOtherwiseAreTypedByNumber()
         Dim log = Run(Input("cols.dta"), before:=Sub()
                                                      Dim roles = {"VARIABLE", "DATE", "VALUE", "N"}
+                                                     ' A name where a number is asked for is asked again.
+                                                     Dim first = WaitWindow("column label for VARIABLE\.")
+                                                     TypeText("varname")
+                                                     Keys("Return")
+                                                     Do While WaitWindow("column label for VARIABLE\.") = first
+                                                         Threading.Thread.Sleep(200)
+                                                     Loop
                                                      For k As Integer = 0 To 3
                                                          WaitWindow("column label for " & roles(k) & "\.")
                                                          TypeText(CStr(k + 1))
