@@ -38,9 +38,11 @@ Partial Friend Class Form1
 		QBuild = QBuild & Crlf & Crlf & "Specify a condition for selection"
 		Dim X As String = UCase(InputBox(QBuild))
 		X = Trim(X)
+		' Cancel, or an empty box, leaves the records as they are.
+		If X = "" Then Exit Sub
 		Dim TempString As String = X 'save unedited copy for subsequent reporting
 		Dim TempLength, SavePoint As Short
-		Dim NeedSpace, NeedChar, NeedChar2 As Short
+		Dim Depth, Pos, NeedChar, NeedChar2 As Short
 		Dim NUnions, NotFound, N, OpLen As Short
 		ReversePolish(X, TempLength)
 		Dim LogRelLast(TempLength), Operate(TempLength) As Short
@@ -48,6 +50,7 @@ Partial Friend Class Form1
 		Dim CondString(TempLength) As String
 		Dim CondRelIndex(TempLength) As Short
 		Dim CondValue(TempLength) As String
+		Dim Stack(TempLength) As Short
 		For I = 1 To TempLength
 			If Rpolish(I) = "&" Or Rpolish(I) = "|" Then
 				NUnions = NUnions + 1
@@ -89,20 +92,30 @@ Partial Friend Class Form1
 					Exit For
 				End If
 			Next L
-			' CSng raises an error when the value is not numeric.
+			If L > EndCol Then
+				MsgBox("Column " & CHolder & " not found")
+				Exit Sub
+			End If
+			If Not IsNumeric(CondValue(Jop)) Then
+				MsgBox(CondValue(Jop) & " is not a number")
+				Exit Sub
+			End If
 			CondValue(Jop) = CSng(CondValue(Jop))
 			QueryInfo = Crlf & "Query Specification: " & TempString
 		Next Jop
-		Dim AvoidDuplicates, NUniqueVar As Short
+		Dim AvoidDuplicates As Short
 		AvoidDuplicates = B
-		' Only adjacent conditions on the same column share a Qhold row; columns 3, 3, 5 give
-		' LogRelIndex 1, 1, 2 and AvoidDuplicates 2.
+		' Adjacent conditions on the same column need one Qhold row, so columns 3, 3, 5 give
+		' AvoidDuplicates 2; that is at least the number of distinct columns.
 		For M = 1 To B
 			If CondVar(M) = CondVar(M - 1) Then AvoidDuplicates = AvoidDuplicates - 1
 		Next M
+		' QueryDta fills one Qhold row a column, in file order, so a condition reads the row of its
+		' column's rank among the columns queried: columns 5, 3, 5 give LogRelIndex 2, 1, 2.
 		For M = 1 To B
-			If CondVar(M) <> CondVar(M - 1) Then NUniqueVar = NUniqueVar + 1
-			LogRelIndex(M) = NUniqueVar
+			For N = 1 To CondVar(M)
+				If Array.IndexOf(CondVar, N) > 0 Then LogRelIndex(M) = LogRelIndex(M) + 1
+			Next N
 		Next M
 		
 		ReDim Qhold(AvoidDuplicates, Nrecords)
@@ -128,23 +141,21 @@ Partial Friend Class Form1
 				End Select
 			Next Jop
 			SavePoint = 0
+			Depth = 0
 			For N = 1 To NUnions
-				' NeedSpace counts the conditions between the previous logical operator and this
-				' one. For "a or b and c" the postfix is a b | c &: the | has two conditions
-				' before it, and the & takes the | result and c.
-				NeedSpace = LogRelLast(N) - SavePoint - 1
+				' The conditions since the previous logical operator go on a stack of postfix
+				' positions, and each operator takes the top two and leaves its own result. For
+				' "a and b or c" the postfix is a b c | &: the | takes b and c, and the & takes a
+				' and the | result.
+				For Pos = SavePoint + 1 To LogRelLast(N) - 1
+					Depth = Depth + 1
+					Stack(Depth) = Pos
+				Next Pos
 				SavePoint = LogRelLast(N)
-				Select Case NeedSpace
-					Case 2
-						NeedChar = LogRelLast(N) - 2
-						NeedChar2 = LogRelLast(N) - 1
-					Case 1
-						NeedChar = LogRelLast(N - 1)
-						NeedChar2 = LogRelLast(N) - 1
-					Case 0
-						NeedChar = LogRelLast(N - 2)
-						NeedChar2 = LogRelLast(N - 1)
-				End Select
+				NeedChar = Stack(Depth - 1)
+				NeedChar2 = Stack(Depth)
+				Depth = Depth - 1
+				Stack(Depth) = LogRelLast(N)
 				' AND is the product of 0/1 results; OR is their sum capped at 1.
 				If Rpolish(LogRelLast(N)) = "&" Then
 					Operate(LogRelLast(N)) = Operate(NeedChar) * Operate(NeedChar2)

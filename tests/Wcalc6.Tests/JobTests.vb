@@ -118,21 +118,30 @@ Public Class JobTests
     End Sub
 
     <Theory>
-    <InlineData("topic<>2 or subtopic>=4", 32, 4)>
-    <InlineData("subtopic<=1", 16, 2)>
-    <InlineData("topic>1 and subtopic>3", 8, 1)>
-    Public Sub QueryOperatorsSelect(condition As String, records As Integer, series As Integer)
-        Dim log = Run(Input("q118.dta"), before:=Sub() Ask(condition))
+    <InlineData("q118.dta", "topic<>2 or subtopic>=4", 32, 4)>
+    <InlineData("q118.dta", "subtopic<=1", 16, 2)>
+    <InlineData("q118.dta", "topic>1 and subtopic>3", 8, 1)>
+    <InlineData("q118.dta", "subtopic>3 and topic=3", 8, 1)>
+    <InlineData("q118.dta", "topic=1 and subtopic<3 or subtopic>3", 16, 2)>
+    <InlineData("q105.dta", "subtopic<0", 8, 1)>
+    Public Sub QueryOperatorsSelect(file As String, condition As String, records As Integer, series As Integer)
+        Dim log = Run(Input(file), before:=Sub() Ask(condition))
         Assert.Contains(records & " records after query", log)
         Assert.Contains("Number of Series: " & series, log)
     End Sub
 
-    <Fact>
-    Public Sub QueryWithoutOperatorIsRefusedAndAllRecordsStay()
+    <Theory>
+    <InlineData("topic", True)>
+    <InlineData("topik=1", True)>
+    <InlineData("topic=x", True)>
+    <InlineData("", False)>
+    Public Sub QueryThatCannotBeReadIsRefusedAndAllRecordsStay(condition As String, told As Boolean)
         Dim log = Run(Input("q117.dta"), before:=Sub()
-                                                     Ask("topic")
-                                                     WaitWindow("^Wcalc6$")
-                                                     Keys("Return")
+                                                     Ask(condition)
+                                                     If told Then
+                                                         WaitWindow("^Wcalc6$")
+                                                         Keys("Return")
+                                                     End If
                                                  End Sub)
         Assert.DoesNotContain("records after query", log)
         Assert.Contains("40 records after date scan", log)
