@@ -33,7 +33,7 @@ Partial Friend Class Form1
 		strIn = Trim(strIn)
 		' Removes one pair of enclosing double quotes after trimming. Example: "x" becomes x,
 		' while a lone quote is returned unchanged.
-		If Len(strIn) > 1 And funLeft(strIn, 1) = Chr(34) And funRight(strIn, 1) = Chr(34) Then
+		If Len(strIn) > 1 AndAlso funLeft(strIn, 1) = Chr(34) AndAlso funRight(strIn, 1) = Chr(34) Then
 			QIn = Mid(strIn, 2, Len(strIn) - 2)
 		Else
 			QIn = strIn
@@ -153,13 +153,13 @@ Partial Friend Class Form1
 				Response = MessageBox.Show(strLine, "Read error in Module PreRead", MessageBoxButtons.OK, MessageBoxIcon.Hand)
 				Environment.Exit(0)
 			End If
-			strPer = Mid(LineIn, a + 1, b - a)
+			strPer = Mid(LineIn, a + 1, b - a - 1)
 			'Test whether Per has a dash
 			c = InStr(strPer, "-")
 			If c = 0 Then
 				c = InStr(strPer, "/")
 			End If
-			If c = 0 Then
+			If c = 0 And RecordCount = 1 Then
 				Blank = True
 				' A first line with no date acts as a header: the count drops back to 0 and the
 				' line read here is taken as record 1.
@@ -465,7 +465,8 @@ Partial Friend Class Form1
         CommonDialog1Open.Filter =
             "Stata Dta File *.dta|*.dta|Ascii File *.txt|*.txt"
 
-        CommonDialog1Open.ShowDialog()
+        ' Cancel ends the program, as the Cancel button does.
+        If CommonDialog1Open.ShowDialog() <> DialogResult.OK Then Environment.Exit(0)
         File = CommonDialog1Open.FileName()
         FileType = CommonDialog1Open.FilterIndex
         ' FilterIndex 2 is the text filter. It is moved to 3 so that 2 stays the unsupported wk1

@@ -13,12 +13,27 @@ Public Class JobTests
     End Sub
 
     <Fact>
+    Public Sub CancelInTheOpenDialogEndsTheProgram()
+        Dim exe = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Wcalc6.exe")
+        Using p = Process.Start(New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False})
+            Try
+                WaitWindow("^Open$")
+                Keys("Escape")
+                Assert.True(p.WaitForExit(30000))
+                Assert.Equal(0, p.ExitCode)
+            Finally
+                If Not p.HasExited Then p.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextFileIsReadWhole_UnsortedAndCaseWeighted()
-        ' Tab delimited, no header, US dates, lines in reverse order. Item a's 2000 is 50 with 100
+        ' Tab delimited, no header, US dates and one with dots, lines in reverse order. Item a's 2000 is 50 with 100
         ' cases and 60 with 300 cases, so 57.5; empty and 0 counts are 1000 each.
         Dim lines As New List(Of String) From {
             "a	03/01/2000	50	100", "a	09/01/2000	60	300", "a	06/15/2001	60	", "a	06/15/2002	62.5	0", "a	06/15/2003	70	",
-            "b	06/15/2000	40	", "b	06/15/2001	42	", "b	06/15/2002	45	", "b	06/15/2003	41	",
+            "b	06/15/2000	40	", "b	06/15/2001	42	", "b	2002.06.15	45	", "b	06/15/2003	41	",
             "c	06/15/2000	30	", "c	06/15/2001	35	", "c	06/15/2002	33	", "c	06/15/2003	38	"}
         lines.Reverse()
         Dim log = Run(Input("tab.txt", lines))

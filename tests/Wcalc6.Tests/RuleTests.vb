@@ -119,6 +119,12 @@ Public Class RuleTests
         Assert.Equal(0.0!, Mood(1, 7))
     End Sub
 
+    <Fact>
+    Public Sub QtrimDropsBlanksAndOnePairOfQuotes()
+        Assert.Equal("x", Form.Qtrim(" ""x"" "))
+        Assert.Equal("", Form.Qtrim("   "))
+    End Sub
+
     ''' <summary>The postfix form the query evaluates.</summary>
     Private Function Postfix(expression As String) As String
         Dim n As Short
