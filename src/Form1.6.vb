@@ -116,7 +116,7 @@ Partial Class Form1
                 For P = 1 To Nperiods
                     ' Missing zeros are left at 0 so they stay missing, and nothing is rescaled
                     ' when Std is 0. For example, 60 with mean 50 and std 10 becomes 110.
-                    If Issue(P, V) * Std(V) > 0 Then Issue(P, V) = 100 + 10 * (Issue(P, V) - Av(V)) / Std(V)
+                    If Issue(P, V) <> 0 And Std(V) > 0 Then Issue(P, V) = 100 + 10 * (Issue(P, V) - Av(V)) / Std(V)
                 Next
             Else
                 ' Std 0 marks the series for removal in ReduceMat.

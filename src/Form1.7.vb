@@ -200,7 +200,7 @@ Partial Class Form1
             Ncases(V) = iland 'Count observations
             'Check standard deviations: if too small, skip the correlation
             If Std(V) > 0.001 Then R(Pass, V) = Corr(Nperiods) 'Here is the correlation
-            If Pass = 1 Then LoadWt(V) = R(1, V) * Ncases(V) 'Loading weighted by cases
+            LoadWt(V) = R(1, V) * Ncases(V) 'Loading weighted by cases
             ' The second-dimension loading is shrunk by the variance already explained, e.g. R1 =
             ' 0.8 and raw 0.5 give 0.5 * 0.36 = 0.18.
             If Pass = 2 Then R(Pass, V) = R(Pass, V) * (1 - R(1, V) ^ 2) 'Residual R squared

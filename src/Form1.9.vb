@@ -152,6 +152,8 @@ Partial Friend Class Form1
 				End If
 				OVlap = NewPeriod
 			Next P
+			fntFont.Dispose()
+			drawBrush.Dispose()
 		End If
 		'DRAW IN THE GRAPH ITSELF
 
