@@ -15,61 +15,59 @@ Partial Friend Class Form1
         Dim TestByte, ByteOrder As Short
         Dim QString As String
         Dim Qdouble As Double
-        Dim PweaveW As Short
+        Dim Unused As Short
         Dim VarLen(4) As Short
-        Dim Limit16 As Short
-        Dim Limit32 As Integer
         Dim lngPointer As Integer
         Dim TypeFiles As Short
-        Dim Quart As Single
+        Dim Qsingle As Single
         Dim Skip As Short
         Dim Obs As Integer
-        Dim Limit As Integer
-        Dim Valu() As Long
+        Dim ExpLength As Integer
+        Dim Map() As Long
         Dim TVar As Short
-        Dim Jump As Integer
+        Dim Nobs As Integer
         Dim strTest As String = ""
-        ReDim Valu(15)
+        ReDim Map(15)
         Dim BinTimeStamp As String
         Dim a As SByte, b As Short
-        Dim MinLength As Short
-        Dim VPLength As Short
-        Dim LowerVarLim As Short, UpperVarLim As Short
+        Dim NameWidth As Short
+        Dim FormatWidth As Short
+        Dim VarLabelWidth As Short, ValueLabelWidth As Short
         Dim Offset1 As Integer
-        Dim RawValues As String()
+        Dim LabTypList As String()
         Dim SkipBuf() As Byte
-        Dim SEgmentLength, DeltaByte As Short
-        Dim CloseDelta As Short
+        Dim ExpType, SortEntry As Short
+        Dim Chr1Pos As Short
         Dim J1, J2, AsciiNull As Short
 
-        ReDim RawValues(20)
+        ReDim LabTypList(20)
         ' These widths are chosen from the StRelease value held before this file's header is read.
         ' The reads below overwrite StRelease.
         If StRelease > 104 Then
-            VPLength = 12
+            FormatWidth = 12
         Else
-            VPLength = 7
+            FormatWidth = 7
         End If
         If StRelease > 113 Then
-            VPLength = 49
+            FormatWidth = 49
         End If
         If StRelease > 107 Then
-            LowerVarLim = 81
+            VarLabelWidth = 81
         Else
-            LowerVarLim = 32
+            VarLabelWidth = 32
         End If
         If StRelease > 107 Then
-            MinLength = 33
+            NameWidth = 33
         Else
-            MinLength = 9
+            NameWidth = 9
         End If
         If StRelease > 107 Then
-            UpperVarLim = 33
+            ValueLabelWidth = 33
         Else
-            UpperVarLim = 9
+            ValueLabelWidth = 9
         End If
-        Dim ColNameSize As Short = 81
-        If StRelease < 108 Then ColNameSize = 32
+        Dim DataLabelWidth As Short = 81
+        If StRelease < 108 Then DataLabelWidth = 32
 
         If StRelease < 117 Then
 
@@ -82,34 +80,34 @@ Partial Friend Class Form1
             Offset1 = Offset1 + 1
             TypeFiles = br.ReadByte()
             Offset1 = Offset1 + 1
-            PweaveW = br.ReadByte()
+            Unused = br.ReadByte()
             Offset1 = Offset1 + 1
             NVar = br.ReadInt16()
             Offset1 = Offset1 + 2
-            Jump = br.ReadInt32()
+            Nobs = br.ReadInt32()
             Offset1 = Offset1 + 4
             ' This rejects counts larger than the file before the ReDim calls allocate arrays of
             ' that size.
-            If Jump < 0 OrElse Jump > br.BaseStream.Length Then
+            If Nobs < 0 OrElse Nobs > br.BaseStream.Length Then
                 MsgBox("invalid number of observations")
                 br.Close()
                 Exit Sub
             End If
-            ' The array gets Jump + 1 elements, and element 0 is unused because the loops start at
+            ' The array gets Nobs + 1 elements, and element 0 is unused because the loops start at
             ' 1.
-            ReDim QValue(Jump)
-            RecordCount = Jump
-            Nrows = Jump
+            ReDim QValue(Nobs)
+            RecordCount = Nobs
+            Nrows = Nobs
 
             TVar = NVar + 1
 
         Else ' file release 117, and perhaps later  
             ' From release 117 every header part sits between tags, which FindEntry and FindExit
             ' step past.
-            Dim Byte0, NameLength As Byte
+            Dim Byte0 As Byte
             Dim f$
             Dim s As String
-            Dim H1 As Long
+            Dim SkipLength As Long
             Dim S1, S2 As Byte, StLon As Integer
             ' The length is 19, so Offset1 becomes 20 and the loop consumes the 19 opening-tag
             ' bytes.
@@ -126,20 +124,20 @@ Partial Friend Class Form1
             s = FindExit(f$, Offset1, br)
             f$ = "N" : Offset1 = FindEntry(f$, Offset1, br)
             ' Release 117 stores N in 4 bytes, later releases in 8.
-            If StRelease = 117 Then : Jump = br.ReadInt32() : Offset1 = Offset1 + 4
-            Else : Jump = br.ReadInt64() : Offset1 = Offset1 + 8
+            If StRelease = 117 Then : Nobs = br.ReadInt32() : Offset1 = Offset1 + 4
+            Else : Nobs = br.ReadInt64() : Offset1 = Offset1 + 8
             End If
-            If Jump < 0 OrElse Jump > br.BaseStream.Length Then
+            If Nobs < 0 OrElse Nobs > br.BaseStream.Length Then
                 MsgBox("invalid number of observations")
                 br.Close()
                 Exit Sub
             End If
-            ReDim QValue(Jump)
+            ReDim QValue(Nobs)
             s = FindExit(f$, Offset1, br)
-            RecordCount = Jump
-            Nrows = Jump
+            RecordCount = Nobs
+            Nrows = Nobs
             TVar = NVar + 1
-            ReDim RawValues(TVar)
+            ReDim LabTypList(TVar)
             ReDim MaxLength(TVar)
             ReDim ColLabel(TVar)
             f$ = "label" : Offset1 = FindEntry(f$, Offset1, br)
@@ -158,7 +156,7 @@ Partial Friend Class Form1
             f$ = "map" : Offset1 = FindEntry(f$, Offset1, br)
             ' The map holds 14 eight-byte offsets. Entries 5 and 10 are used below to skip
             ' sections.
-            For Obs = 1 To 14 : Valu(Obs) = br.ReadInt64() : Next
+            For Obs = 1 To 14 : Map(Obs) = br.ReadInt64() : Next
             s = FindExit(f$, Offset1, br)
 
             f$ = "variable_types"
@@ -173,21 +171,21 @@ Partial Friend Class Form1
 
                 Select Case StLon
                     Case Is <= 2045
-                        RawValues(J1) = StLon
+                        LabTypList(J1) = StLon
                         MaxLength(J1) = StLon
                     Case 32768
-                        RawValues(J1) = "strL"
+                        LabTypList(J1) = "strL"
                         MaxLength(J1) = 8
                     Case 65526
-                        RawValues(J1) = "d"
+                        LabTypList(J1) = "d"
                     Case 65527
-                        RawValues(J1) = "f"
+                        LabTypList(J1) = "f"
                     Case 65528
-                        RawValues(J1) = "l"
+                        LabTypList(J1) = "l"
                     Case 65529
-                        RawValues(J1) = "i"
+                        LabTypList(J1) = "i"
                     Case 65530
-                        RawValues(J1) = "b"
+                        LabTypList(J1) = "b"
                 End Select
                 Offset1 = Offset1 + 2
             Next J1
@@ -195,41 +193,41 @@ Partial Friend Class Form1
             f$ = "varnames"
             ' Names are fixed-width fields padded with nulls, and the name ends at the first null.
             If StRelease > 117 Then
-                NameLength = 129
+                NameWidth = 129
             Else
-                NameLength = 33
+                NameWidth = 33
             End If
             Offset1 = FindEntry(f$, Offset1, br)
             For J2 = 1 To NVar
                 strTest = ""
-                For Obs = 1 To NameLength
+                For Obs = 1 To NameWidth
                     strTest = strTest & Chr(br.ReadByte()) ' convert to ASCII character
                 Next Obs
                 AsciiNull = InStr(strTest, Chr(0))
                 ' Math.Max keeps the length from going negative when no null is found, because
                 ' InStr then returns 0.
                 ColLabel(J2) = strTest.Substring(0, Math.Max(AsciiNull - 1, 0))
-                Offset1 = Offset1 + NameLength
+                Offset1 = Offset1 + NameWidth
             Next J2
             s = FindExit(f$, Offset1, br)
             ' This skips the bytes between the offsets in map entries 5 and 10 without reading
             ' them.
-            H1 = Valu(10) - Valu(5)
-            For lngPointer = 1 To H1 : Byte0 = br.ReadByte : Offset1 = Offset1 + 1 : Next lngPointer
+            SkipLength = Map(10) - Map(5)
+            For lngPointer = 1 To SkipLength : Byte0 = br.ReadByte : Offset1 = Offset1 + 1 : Next lngPointer
             f$ = "data" : Offset1 = FindEntry(f$, Offset1, br)
         End If
 
         If StRelease < 117 Then
 
-            ReDim RawValues(TVar)
+            ReDim LabTypList(TVar)
             ReDim MaxLength(TVar)
             ReDim ColLabel(TVar)
 
             '  read labels
-            QString = ReadBytesToString(ColNameSize, br)
-            ' The data label takes ColNameSize (81, or 32 before release 108) bytes. The timestamp
-            ' takes 18 bytes, and only from release 105.
-            Offset1 = Offset1 + ColNameSize
+            QString = ReadBytesToString(DataLabelWidth, br)
+            ' The data label takes DataLabelWidth (81, or 32 before release 108) bytes. The
+            ' timestamp takes 18 bytes, and only from release 105.
+            Offset1 = Offset1 + DataLabelWidth
             If StRelease > 104 Then
                 BinTimeStamp = ReadBytesToString(18, br)
                 Offset1 = Offset1 + 18
@@ -252,17 +250,17 @@ Partial Friend Class Form1
                     Offset1 = Offset1 + 1
                     Select Case TestByte
                         Case 251
-                            RawValues(J) = "b"
+                            LabTypList(J) = "b"
                         Case 252
-                            RawValues(J) = "i"
+                            LabTypList(J) = "i"
                         Case 253
-                            RawValues(J) = "l"
+                            LabTypList(J) = "l"
                         Case 254
-                            RawValues(J) = "f"
+                            LabTypList(J) = "f"
                         Case 255
-                            RawValues(J) = "d"
+                            LabTypList(J) = "d"
                         Case Else
-                            RawValues(J) = TestByte
+                            LabTypList(J) = TestByte
                             MaxLength(J) = TestByte
                     End Select
                 Next J
@@ -271,58 +269,56 @@ Partial Friend Class Form1
                 ' width. For example, 130 gives a width of 3.
                 For J = 1 To NVar
 
-                    RawValues(J) = Chr(br.ReadByte())
+                    LabTypList(J) = Chr(br.ReadByte())
                     'convert to ascii character
-                    If Asc(RawValues(J)) > 127 Then MaxLength(J) = Asc(RawValues(J)) - 127
+                    If Asc(LabTypList(J)) > 127 Then MaxLength(J) = Asc(LabTypList(J)) - 127
                 Next J
             End If
             '  read label names
             For J = 1 To NVar
                 ' Name fields are 33 bytes from release 108 and 9 bytes before it.
-                strTest = ReadBytesToString(MinLength, br)
-                Offset1 = Offset1 + MinLength
+                strTest = ReadBytesToString(NameWidth, br)
+                Offset1 = Offset1 + NameWidth
                 AsciiNull = InStr(strTest, Chr(0))
                 ColLabel(J) = funLeft(strTest, AsciiNull - 1)
                 'Check for delimiter with  StataVersion 8.1 or above
-                CloseDelta = InStr(strTest, Chr(1))
-                If CloseDelta > 0 Then
-                    ColLabel(J) = funLeft(ColLabel(J), CloseDelta - 1)
+                Chr1Pos = InStr(strTest, Chr(1))
+                If Chr1Pos > 0 Then
+                    ColLabel(J) = funLeft(ColLabel(J), Chr1Pos - 1)
                 End If
             Next J
             ' This reads and discards NVar + 1 two-byte entries.
             For J = 1 To NVar + 1
-                DeltaByte = br.ReadInt16() : Offset1 = Offset1 + 2
-            Next J
-            ReDim SkipBuf(49)
-            For J = 1 To NVar
-                SkipBuf = br.ReadBytes(VPLength) 'reads unwanted varlabel
-                Offset1 = Offset1 + VPLength
+                SortEntry = br.ReadInt16() : Offset1 = Offset1 + 2
             Next J
             For J = 1 To NVar
-                SkipBuf = br.ReadBytes(UpperVarLim) 'reads unwanted var format
-                Offset1 = Offset1 + UpperVarLim
+                SkipBuf = br.ReadBytes(FormatWidth) 'reads unwanted var format
+                Offset1 = Offset1 + FormatWidth
             Next J
             For J = 1 To NVar
-                SkipBuf = br.ReadBytes(LowerVarLim) 'reads unwanted 
-                Offset1 = Offset1 + LowerVarLim
+                SkipBuf = br.ReadBytes(ValueLabelWidth) 'reads unwanted value label name
+                Offset1 = Offset1 + ValueLabelWidth
+            Next J
+            For J = 1 To NVar
+                SkipBuf = br.ReadBytes(VarLabelWidth) 'reads unwanted varlabel
+                Offset1 = Offset1 + VarLabelWidth
             Next J
             '  begin multiple reads if more than one string segment
-            SEgmentLength = 99
+            ExpType = 99
             ' Each entry is a 1-byte type followed by a length of 2 bytes before release 108 and 4
-            ' bytes from it. The loop ends when both are zero. SEgmentLength starts at 99 so that
+            ' bytes from it. The loop ends when both are zero. ExpType starts at 99 so that
             ' the loop is entered.
-            Do While ((StRelease > 104) And ((SEgmentLength + Limit) <> 0))
-                SEgmentLength = br.ReadByte() 'tag usually equals 0, end 22
+            Do While ((StRelease > 104) And ((ExpType + ExpLength) <> 0))
+                ExpType = br.ReadByte() 'tag usually equals 0, end 22
                 Offset1 = Offset1 + 1
                 If StRelease < 108 Then
-                    Limit16 = br.ReadInt16() : Offset1 = Offset1 + 2 : Limit = Limit16
+                    ExpLength = br.ReadInt16() : Offset1 = Offset1 + 2
                 Else
-                    Limit32 = br.ReadInt32() : Limit = Limit32
-                    If Limit > 49 Then ReDim SkipBuf(Limit)
+                    ExpLength = br.ReadInt32()
                 End If
-                If (Limit > 0) Then
-                    SkipBuf = br.ReadBytes(Limit) 'skip over it
-                    Offset1 = Offset1 + Limit
+                If (ExpLength > 0) Then
+                    SkipBuf = br.ReadBytes(ExpLength) 'skip over it
+                    Offset1 = Offset1 + ExpLength
                 End If
             Loop
         End If
@@ -330,10 +326,10 @@ Partial Friend Class Form1
         ' read, even unused ones, to keep the stream aligned. Skip follows file order, not CondVar
         ' order. For example, with CondVar = {5, 2}, variable 2 goes to Qhold(1, Obs) and variable
         ' 5 to Qhold(2, Obs).
-        For Obs = 1 To Jump
+        For Obs = 1 To Nobs
             Skip = 0
             For J = 1 To NVar
-                QString = RawValues(J)
+                QString = LabTypList(J)
                 If (QString = "b") Then
                     a = br.ReadSByte : Offset1 = Offset1 + 1
                     For K = 1 To Ncond ' extract condition variable values
@@ -353,9 +349,9 @@ Partial Friend Class Form1
                         End If
                     Next K
                 ElseIf (QString = "f") Then
-                    Quart = br.ReadSingle() : Offset1 = Offset1 + 4
+                    Qsingle = br.ReadSingle() : Offset1 = Offset1 + 4
                     For K = 1 To Ncond
-                        If (CondVar(K) = J) Then : Skip = Skip + 1 : Qhold(Skip, Obs) = Quart : Exit For
+                        If (CondVar(K) = J) Then : Skip = Skip + 1 : Qhold(Skip, Obs) = Qsingle : Exit For
                         End If
                     Next K
                 ElseIf (QString = "d") Then
@@ -373,7 +369,7 @@ Partial Friend Class Form1
         br.Close()
         MinDate = CInt(sngDate(1))
         MaxDate = MinDate
-        For Obs = 1 To Jump
+        For Obs = 1 To Nobs
             If (sngDate(Obs) < MinDate) Then : MinDate = CInt(sngDate(Obs))
             End If
             If (sngDate(Obs) > MaxDate) Then : MaxDate = CInt(sngDate(Obs))

@@ -14,19 +14,19 @@ Partial Friend Class Form1
         Dim BinRead As BinaryReader
         Dim ByteOrder As Short
         Dim Ch As Byte
-        Dim Caption As String
+        Dim DataLabel As String
         Dim D As Double
-        Dim Nbytes As Short
-        Dim F As Single
-        Dim FileSize As Short
+        Dim DataLabelWidth As Short
+        Dim FileLength As Single
+        Dim Unused As Short
         Dim K As Short
         Dim FL As Single
-        Dim MaxLen As Short
+        Dim FormatWidth As Short
         Dim ColNo As Short
         Dim RowLen(4) As Short
         Dim J2 As Integer
         Dim I16 As Short
-        Dim NFmt As Short
+        Dim ValueLabelWidth As Short
         Dim I As Integer
         Dim L32 As Integer
         Dim DateCol As Short
@@ -37,38 +37,36 @@ Partial Friend Class Form1
         Dim I3 As Short
         Dim L As Integer
         Dim strTEMP As String
-        Dim COLNum As Short
+        Dim SortEntry As Short
         Dim strLabel As String = ""
-        Dim LabelList(15) As Long
-        Dim VariableLabel As String
+        Dim Map(15) As Long
+        Dim TimeStamp As String
         Dim LabTypList() As String
         Dim VarNo As Short
         Dim K2 As Short
-        Dim L1 As Short
-        Dim K1 As Short
+        Dim VarLabelWidth As Short
+        Dim NameWidth As Short
         Dim I5 As Short
         Dim I4 As Short
-        Dim IntNRow As Long
+        Dim SkipLength As Long
         Dim Test8 As String
         Dim strExit As String
         Dim Ch1 As Byte
         Dim Ch8 As Byte
         Dim J1 As Integer
         Dim I2 As Integer
-        Dim L3 As Short
-        Dim L2 As Integer
-        Dim I6 As Short
-        Dim I32 As Integer
+        Dim ExpType As Short
+        Dim ExpLength As Integer
         Dim Temp() As Byte
 
         Try
-            BinRead = New BinaryReader(DirectCast(New FileStream(InFile, FileMode.Open, FileAccess.Read), Stream))
+            BinRead = New BinaryReader(New FileStream(InFile, FileMode.Open, FileAccess.Read))
         Catch IOExcep As System.IO.IOException
             MsgBox(IOExcep.Message & "cannot open file")
             Exit Sub
         End Try
         ReDim LabTypList(20)
-        F = FileLen(InFile)
+        FileLength = FileLen(InFile)
         ' PeekChar leaves the first byte unread. A leading "<" marks the tagged layout, which is
         ' taken as release 117 until the release tag is read. Otherwise the byte itself is the
         ' release number.
@@ -76,26 +74,26 @@ Partial Friend Class Form1
         If Chr(Ch) = "<" Then StRelease = 117 Else StRelease = Ch
         ' These field widths depend on the release. Each must match, or every later read in the
         ' older layout is misaligned.
-        If StRelease > 104 Then MaxLen = 12 Else MaxLen = 7
-        If StRelease > 113 Then MaxLen = 49
-        If StRelease > 107 Then L1 = 81 Else L1 = 32
-        If StRelease > 107 Then K1 = 33 Else K1 = 9
-        If StRelease > 107 Then NFmt = 33 Else NFmt = 9
-        If StRelease > 107 Then Nbytes = 81 Else Nbytes = 32
+        If StRelease > 104 Then FormatWidth = 12 Else FormatWidth = 7
+        If StRelease > 113 Then FormatWidth = 49
+        If StRelease > 107 Then VarLabelWidth = 81 Else VarLabelWidth = 32
+        If StRelease > 107 Then NameWidth = 33 Else NameWidth = 9
+        If StRelease > 107 Then ValueLabelWidth = 33 Else ValueLabelWidth = 9
+        If StRelease > 107 Then DataLabelWidth = 81 Else DataLabelWidth = 32
         If StRelease < 117 Then
-            FileSize = BinRead.ReadByte
+            Unused = BinRead.ReadByte
             ByteOrder = BinRead.ReadByte
             L = L + 1
             K = BinRead.ReadByte
             L = L + 1
-            FileSize = BinRead.ReadByte
+            Unused = BinRead.ReadByte
             L = L + 1
             NVar = BinRead.ReadInt16   ' number of variables
             L = L + 2
             I = BinRead.ReadInt32  'number of observations
             L = L + 4
             ' Bounds the count by the file length before it sizes the arrays with ReDim.
-            If I < 0 OrElse I > F Then
+            If I < 0 OrElse I > FileLength Then
                 BinRead.Close()
                 MsgBox(InFile & " has an invalid number of observations")
                 Exit Sub
@@ -133,7 +131,7 @@ Partial Friend Class Form1
                 L = L + 8
             End If
             strExit = FindExit(Test8, L, BinRead)
-            If I < 0 OrElse I > F Then
+            If I < 0 OrElse I > FileLength Then
                 BinRead.Close()
                 MsgBox(InFile & " has an invalid number of observations")
                 Exit Sub
@@ -153,26 +151,26 @@ Partial Friend Class Form1
             ' From release 118 the label and timestamp contents go through UTFString before
             ' FindExit consumes the closing tag.
             If StRelease < 118 Then
-                Caption = FindExit(Test8, L, BinRead)
+                DataLabel = FindExit(Test8, L, BinRead)
             Else
-                Caption = UTFString(2, L, BinRead)
+                DataLabel = UTFString(2, L, BinRead)
                 strLabel = FindExit(Test8, L, BinRead)
             End If
             Test8 = "timestamp"
             L = FindEntry(Test8, L, BinRead)
             If StRelease < 118 Then
-                VariableLabel = FindExit(Test8, L, BinRead)
+                TimeStamp = FindExit(Test8, L, BinRead)
             Else
-                VariableLabel = UTFString(1, L, BinRead)
+                TimeStamp = UTFString(1, L, BinRead)
                 strLabel = FindExit(Test8, L, BinRead)
             End If
             Test8 = "header"
             strExit = FindExit(Test8, L, BinRead)
             Test8 = "map"
             L = FindEntry(Test8, L, BinRead)
-            ' The map holds 14 eight-byte entries, kept in LabelList(1) to LabelList(14).
+            ' The map holds 14 eight-byte entries, kept in Map(1) to Map(14).
             For J2 = 1 To 14
-                LabelList(J2) = BinRead.ReadInt64
+                Map(J2) = BinRead.ReadInt64
             Next J2
             strExit = FindExit(Test8, L, BinRead)
             Test8 = "variable_types"
@@ -212,23 +210,23 @@ Partial Friend Class Form1
             strExit = FindExit(Test8, L, BinRead)
             Test8 = "varnames"
             ' Each variable name field is 129 bytes from release 118 and 33 bytes in release 117.
-            If StRelease > 117 Then Ch = 129 Else Ch = 33
+            If StRelease > 117 Then NameWidth = 129 Else NameWidth = 33
             L = FindEntry(Test8, L, BinRead)
             For VarNo = 1 To NVar
                 strLabel = ""
-                For J2 = 1 To Ch
+                For J2 = 1 To NameWidth
                     strLabel = strLabel & Chr(BinRead.ReadByte)
                 Next J2
                 ' The name is the text before the first NUL.
                 I2 = InStr(strLabel, Chr(0))
                 ColLabel(VarNo) = strLabel.Substring(0, I2 - 1)
-                L = L + Ch
+                L = L + NameWidth
             Next VarNo
             strExit = FindExit(Test8, L, BinRead)
             ' Skips, byte by byte, the span between map entries 5 and 10, so the next FindEntry
             ' starts at the data tag.
-            IntNRow = LabelList(10) - LabelList(5)
-            For L32 = 1 To IntNRow
+            SkipLength = Map(10) - Map(5)
+            For L32 = 1 To SkipLength
                 Ch = BinRead.ReadByte
                 L = L + 1
             Next L32
@@ -245,19 +243,19 @@ Partial Friend Class Form1
             ReDim Index(I)
             ReDim Ncases(I)
 
-            Caption = ReadBytesToString(Nbytes, BinRead)
-            L = L + Nbytes
+            DataLabel = ReadBytesToString(DataLabelWidth, BinRead)
+            L = L + DataLabelWidth
             If StRelease > 104 Then
                 ' Only release 105 and later carry the 18-byte timestamp.
-                VariableLabel = ReadBytesToString(18, BinRead)
+                TimeStamp = ReadBytesToString(18, BinRead)
                 L = L + 18
             Else
-                VariableLabel = "no stamp"
+                TimeStamp = "no stamp"
             End If
-            I4 = InStr(Caption, Chr(0))
-            If I4 > 0 Then Caption = funLeft(Caption, I4 - 1)
-            I4 = InStr(VariableLabel, Chr(0))
-            If I4 > 0 Then VariableLabel = funLeft(VariableLabel, I4 - 1)
+            I4 = InStr(DataLabel, Chr(0))
+            If I4 > 0 Then DataLabel = funLeft(DataLabel, I4 - 1)
+            I4 = InStr(TimeStamp, Chr(0))
+            If I4 > 0 Then TimeStamp = funLeft(TimeStamp, I4 - 1)
 
 
             ' From release 111 the type bytes 251 to 255 are numeric types. Any other value is a
@@ -291,8 +289,8 @@ Partial Friend Class Form1
                 Next J
             End If
             For J = 1 To NVar
-                strLabel = ReadBytesToString(K1, BinRead)
-                L = L + K1
+                strLabel = ReadBytesToString(NameWidth, BinRead)
+                L = L + NameWidth
                 I5 = InStr(strLabel, Chr(0))
                 ColLabel(J) = funLeft(strLabel, I5 - 1)
                 I3 = InStr(strLabel, Chr(1))
@@ -350,49 +348,45 @@ Partial Friend Class Form1
         Next ColNo
 
         If StRelease < 117 Then
-            ' Skips NVar+1 two-byte entries, then three per-variable blocks of widths MaxLen, NFmt
-            ' and L1. Only their widths matter here.
+            ' Skips the sort list of NVar+1 two-byte entries, then the per-variable formats, value
+            ' label names and variable labels. Only their widths matter here.
             For J = 1 To NVar + 1
-                COLNum = BinRead.ReadInt16
+                SortEntry = BinRead.ReadInt16
                 L = L + 2
             Next J
-            ReDim Temp(49)
             For J = 1 To NVar
-                Temp = BinRead.ReadBytes(MaxLen)
-                L = L + MaxLen
+                Temp = BinRead.ReadBytes(FormatWidth)
+                L = L + FormatWidth
             Next J
             For J = 1 To NVar
-                Temp = BinRead.ReadBytes(NFmt)
-                L = L + NFmt
+                Temp = BinRead.ReadBytes(ValueLabelWidth)
+                L = L + ValueLabelWidth
             Next J
             For J = 1 To NVar
-                Temp = BinRead.ReadBytes(L1)
-                L = L + L1
+                Temp = BinRead.ReadBytes(VarLabelWidth)
+                L = L + VarLabelWidth
             Next J
             ' Read all expansion data
-            L3 = 99
-            ' Expansion records run until one with type 0 and length 0. L3 starts at 99 so the
-            ' loop runs at least once. Releases before 105 have none.
-            Do While StRelease > 104 And L3 + L2 <> 0
-                L3 = BinRead.ReadByte
+            ExpType = 99
+            ' Expansion records run until one with type 0 and length 0. ExpType starts at 99 so
+            ' the loop runs at least once. Releases before 105 have none.
+            Do While StRelease > 104 And ExpType + ExpLength <> 0
+                ExpType = BinRead.ReadByte
                 L = L + 1
                 ' Before release 108 the record length is 2 bytes; later it is 4 bytes and is
                 ' checked against the file length.
                 If StRelease < 108 Then
-                    I6 = BinRead.ReadInt16
+                    ExpLength = BinRead.ReadInt16
                     L = L + 2
-                    L2 = I6
                 Else
-                    I32 = BinRead.ReadInt32
-                    L2 = I32
-                    If L2 > F Then
+                    ExpLength = BinRead.ReadInt32
+                    If ExpLength > FileLength Then
                         BinRead.Close()
                         MsgBox(InFile & " has an invalid expansion field length")
                         Exit Sub
                     End If
-                    If L2 > 49 Then ReDim Temp(L2)
                 End If
-                If L2 > 0 Then Temp = BinRead.ReadBytes(L2) : L = L + L2
+                If ExpLength > 0 Then Temp = BinRead.ReadBytes(ExpLength) : L = L + ExpLength
             Loop
         End If
 
