@@ -33,7 +33,7 @@ Partial Friend Class Form1
 		strIn = Trim(strIn)
 		' Removes one pair of enclosing double quotes after trimming. Example: "x" becomes x,
 		' while a lone quote is returned unchanged.
-		If Len(strIn) > 1 AndAlso funLeft(strIn, 1) = Chr(34) AndAlso funRight(strIn, 1) = Chr(34) Then
+		If Len(strIn) > 1 AndAlso funLeft(strIn, 1) = ControlChars.Quote AndAlso funRight(strIn, 1) = ControlChars.Quote Then
 			QIn = Mid(strIn, 2, Len(strIn) - 2)
 		Else
 			QIn = strIn
@@ -71,7 +71,6 @@ Partial Friend Class Form1
 	End Function
 	Public Sub PreRead(ByRef File As String)
 
-		Dim strEntry As String = ""
 		Dl = ""
 		Dim iDate As Integer
 		Dim Period As Integer
@@ -79,11 +78,11 @@ Partial Friend Class Form1
 		Dim a As Short
 		Dim b As Short
 		Dim c As Short
-		Dim Dummy As Integer
 		Dim RecOK As Boolean
 		Dim HoldPeriod As String = ""
 		Dim Blank As Boolean
 		Dim Response As DialogResult
+		Dim DelimNo As Integer
 		Blank = False
 		Delim = " ,"
 		Dim strLine As String
@@ -98,12 +97,11 @@ Partial Friend Class Form1
 		LineIn = LineInput(1)
 		Delim = Delim & vbTab
 
-		' DialogResult.OK through Abort run 1 to 3 and serve only as indexes into Delim, trying
-		' space, comma and tab in turn. A delimiter is accepted when it occurs at least three
-		' times in the first line.
-		For Response = DialogResult.OK To DialogResult.Abort
+		' Space, comma and tab are tried in turn. A delimiter is accepted when it occurs at least
+		' three times in the first line.
+		For DelimNo = 1 To Len(Delim)
 			RecOK = True
-			Dl = Delim.Substring(Response - 1, 1)
+			Dl = Delim.Substring(DelimNo - 1, 1)
 			For k = 1 To 3
 				' This works across tries because a failed try leaves a at 0, so the next
 				' delimiter is searched from the start of the line.
@@ -114,7 +112,7 @@ Partial Friend Class Form1
 				End If
 			Next k
 			If RecOK Then Exit For
-		Next Response
+		Next DelimNo
 		If Not RecOK Then
 			strLine = "Delimiter error reading line: " & RecordCount & vbCrLf & LineIn
 			Response = MessageBox.Show(strLine, "Read error in Module PreRead", MessageBoxButtons.OK, MessageBoxIcon.Hand)
@@ -131,7 +129,6 @@ Partial Friend Class Form1
 			If RecordCount Mod 10 = 0 Then
 				' Yielding every 10 records lets the running count repaint during long reads.
 				System.Windows.Forms.Application.DoEvents()
-				Dummy = System.Windows.Forms.Application.OpenForms.Count
 			End If
 			' The first line was already read for delimiter detection, so record 1 reuses it
 			' rather than reading again.
@@ -149,7 +146,7 @@ Partial Friend Class Form1
 			strName = LineIn.Substring(0, a - 1)
 			b = InStr(a + 1, LineIn, Delim)
 			If b = 0 Then
-				strLine = "Delimiter error reading line: " & RecordCount & strEntry & LineIn
+				strLine = "Delimiter error reading line: " & RecordCount & LineIn
 				Response = MessageBox.Show(strLine, "Read error in Module PreRead", MessageBoxButtons.OK, MessageBoxIcon.Hand)
 				Environment.Exit(0)
 			End If
@@ -168,7 +165,7 @@ Partial Friend Class Form1
 			Else
 				c = InStr(b + 1, LineIn, Delim)
 				If c = 0 Then
-					strLine = "Delimiter error reading line: " & RecordCount & strEntry & LineIn
+					strLine = "Delimiter error reading line: " & RecordCount & LineIn
 					Response = MessageBox.Show(strLine, "Read error in Module PreRead", MessageBoxButtons.OK, MessageBoxIcon.Hand)
 					Environment.Exit(0)
 				End If
@@ -284,8 +281,8 @@ Partial Friend Class Form1
 
     Private Sub cmdCancel_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdCancel.Click
         If cmdCancel.Text = "OK" Then
-            MessageBox.Show("Output files are:" & Chr(13) & Chr(10) & Chr(13) & Chr(10) &
-                            LogFile & " and" & Chr(13) & Chr(10) & OutFilePrn, "Wcalc6")
+            MessageBox.Show("Output files are:" & vbCrLf & vbCrLf &
+                            LogFile & " and" & vbCrLf & OutFilePrn, "Wcalc6")
         End If
         ' Both after a finished run, when the button reads OK, and on plain cancel, the process
         ' ends here.
@@ -395,7 +392,6 @@ Partial Friend Class Form1
         ReDim Period(Nperiods)
         lblStatus.Text = "Reading Data"
         System.Windows.Forms.Application.DoEvents()
-        Dummy = System.Windows.Forms.Application.OpenForms.Count
         'Load time periods in Period array
         If Months >= 12 Then
             For L = 1 To Nperiods
@@ -478,11 +474,6 @@ Partial Friend Class Form1
         Dim Answer As Integer
         Dim pos As Integer
         Dim posB As Integer
-        Dim sp As Integer = 2500
-        Dim posA As Integer = 0
-        Dim posM As Integer = 50000
-        Dim negM As Integer = 0 - posM
-        WInches = 5.5
         Delim = " ," & ControlChars.Tab.ToString
         pos = File.IndexOf(":"c) + 1
         If pos = 0 Then
@@ -569,12 +560,12 @@ Partial Friend Class Form1
 
     Private Sub chkEccentric_CheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkEccentric.CheckStateChanged
 
-        Q3toQ3 = CBool(IIf(chkEccentric.CheckState = System.Windows.Forms.CheckState.Checked, True, False))
+        Q3toQ3 = (chkEccentric.CheckState = System.Windows.Forms.CheckState.Checked)
     End Sub
 
 
     Private Sub chkSmoothing_CheckStateChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles chkSmoothing.CheckStateChanged, chkSmoothing.CheckedChanged
-        Smooth = CStr(IIf(chkSmoothing.CheckState = System.Windows.Forms.CheckState.Checked, "Y", "N"))
+        Smooth = If(chkSmoothing.CheckState = System.Windows.Forms.CheckState.Checked, "Y", "N")
     End Sub
     Public Function ToDoubleSafe(ByVal value As String) As Double
         Dim result As Double = 0.0
