@@ -18,16 +18,14 @@ Partial Class Form1
         ReDim NItems(Nperiods)
         ReDim R(2, NVar)
         ReDim OldR(NVar)
-        Dim PeriodIndex, ValidItems, Ncount As Short
+        Dim PeriodIndex, ValidItems As Short
         Dim SumCumSqTemp As Single, Variance, CumSum As Single
-        Dim Rowtemp As Integer
 
         Ndates = 0
-        Rowtemp = 1
         ' If start and end dates are given, then only include the 
         ' records within those dates for aggregration.
 
-        For I = Rowtemp To lngRows
+        For I = 1 To lngRows
             ' Compacting in place is possible because Ndates never exceeds I, so a kept record
             ' only overwrites a slot already read.
             If sngDate(I) >= MinDate And sngDate(I) <= MaxDate Then
@@ -82,7 +80,6 @@ Partial Class Form1
         ' Next Segment calculates Mean==0, Variance=1 
         ' for each adequate variable (items should have valid values for at
         ' least 2 time points)
-        Ncount = 0
         ' ------------------------------------------------------------------
         For V = 1 To NVar
             ' First calculate the mean and variance of the distribution of valid values
@@ -195,7 +192,7 @@ Partial Class Form1
 
     Sub ReduceMat()
 
-        Dim Count As Short, Tm As Boolean, Var2 As Short, ValidItems As Short
+        Dim Count As Short, Found As Boolean, Var2 As Short, ValidItems As Short
         'This routine eliminates variables with no variance
         'or with only one or less observations.
 
@@ -223,11 +220,11 @@ Partial Class Form1
 
         ' Now eliminate the bad items
         Var2 = 1
-        Tm = False
+        Found = False
         ' Survivors move forward in place, which works because Var2 is never behind V.
         For V = 1 To NVar
             'Search to find next valid item
-            Do While Not Tm And Var2 <= NvarOld
+            Do While Not Found And Var2 <= NvarOld
                 If Std(Var2) > 0.001 Then
                     For P = 1 To Nperiods
                         Issue(P, V) = Issue(P, Var2)
@@ -242,12 +239,12 @@ Partial Class Form1
                     Av1(V) = Av(V)
                     Std1(V) = Std(V)
                     Var2 = Var2 + 1
-                    Tm = True
+                    Found = True
                 Else
                     Var2 = Var2 + 1
                 End If
             Loop
-            Tm = False
+            Found = False
         Next V
         'at the conclusion of the above procedure, the Issue array
         'should contain only the means of time series of interest

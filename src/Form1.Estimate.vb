@@ -1,9 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports VB = Microsoft.VisualBasic
 Imports System.Math
-Imports Microsoft.VisualBasic.FileIO
 
 Partial Class Form1
     Inherits System.Windows.Forms.Form
@@ -12,7 +10,7 @@ Partial Class Form1
         Dim Timex As Date
         Dim ans3 As Short
         Dim strOutput As String = ""
-        Dim strDate As String
+        Dim strValue As String
         Dim strOutL As String = ""
         For Pass = 1 To NPass  'process both dimensions
             If Pass = 2 Then PrintLine(1, vbCrLf & vbCrLf & vbCrLf & _
@@ -56,30 +54,26 @@ Partial Class Form1
                 End If
                 Print(3, "")
                 For J = 1 To Nperiods
-                    Dim sngTotItems As String
-                    Dim sngNRatios As String
                     Yr = Int(Period(J))
-                    strDate = Format(Mood(Fb, J), "###0.000")
-                    sngTotItems = Format(NTotItems(J), "#####0")
-                    sngNRatios = Format(NTotRatios(J), "#####0")
+                    strValue = Format(Mood(Fb, J), "###0.000")
                     Select Case AggInterval
                         Case "M", "Q" 'Monthly or Quarterly
                             ' Scales the fractional part of the period to a sub-period number,
                             ' e.g. Fract 4 and period 1990.5 give P = 2.
                             P = Fract * (Period(J) - Yr)
-                            strOutput = CStr(Yr) & "," & CStr(P) & "," & strDate
+                            strOutput = CStr(Yr) & "," & CStr(P) & "," & strValue
                         Case "A"  'Annual
-                            strOutput = CStr(Yr) & "," & strDate
+                            strOutput = CStr(Yr) & "," & strValue
                         Case "O"  'Other Numeric
                             strOutput = CStr(Yr) & "," & CStr(Yr + Years - 1) _
-                                & "," & strDate
+                                & "," & strValue
                         Case "D"
                             ' Curdate is an OLE date serial, so period 1 is MinDate and each later
                             ' period is one day on.
                             Curdate = J - 1 + MinDate  'First date will be Min
                             Timex = Date.FromOADate(Curdate)
                             strOutput = CStr(Curdate) & "," & Format(Timex, "Short Date") & "," & _
-                                    strDate
+                                    strValue
                     End Select
                     PrintLine(3, strOutput)
                 Next J
@@ -93,26 +87,22 @@ Partial Class Form1
                 End If
                 Print(3, "")
                 For J = 1 To Nperiods
-                    Dim sngTotItems As String
-                    Dim sngNRatios As String
                     Yr = Int(Period(J))
-                    strDate = Format(Mood(Fb, J), "###0.000")
-                    sngTotItems = Format(NTotItems(J), "#####0")
-                    sngNRatios = Format(NTotRatios(J), "#####0")
+                    strValue = Format(Mood(Fb, J), "###0.000")
                     Select Case AggInterval
                         Case "M", "Q" 'Monthly or Quarterly
                             P = Fract * (Period(J) - Yr)
-                            strOutput = CStr(Yr) & "," & CStr(P) & "," & strDate
+                            strOutput = CStr(Yr) & "," & CStr(P) & "," & strValue
                         Case "A"  'Annual
-                            strOutput = CStr(Yr) & "," & strDate
+                            strOutput = CStr(Yr) & "," & strValue
                         Case "O"  'Other Numeric
                             strOutput = CStr(Yr) & "," & CStr(Yr + Years - 1) _
-                                & "," & strDate
+                                & "," & strValue
                         Case "D"
                             Curdate = J - 1 + MinDate  'First date will be Min
                             Timex = Date.FromOADate(Curdate)
                             strOutput = CStr(Curdate) & "," & Format(Timex, "Short Date") & "," & _
-                                    strDate
+                                    strValue
                     End Select
 
                     PrintLine(3, strOutput)
@@ -143,18 +133,18 @@ Partial Class Form1
         Dim StrLs As Short
         Dim NRtot As Short
         Dim Tota As Short
-        Dim iland As Short
+        Dim Nobs As Short
         Dim PropCases As Single
         Dim Swl As Single
         Dim lngMax As Integer
 
-        Dim JunkStr As String = ""
-        Dim JunkStr1 As String = ""
+        Dim LoadLine As String = ""
+        Dim IterLine As String = ""
         Dim LoadStr As String
         Dim LoadWt(NVar) As Single
         Dim SortNcase(NVar) As Integer
 
-        Dim sngNh As Single
+        Dim Reliability As Single
 
         ' The name column is never narrower than 10 characters.
         StrLs = 10
@@ -162,7 +152,7 @@ Partial Class Form1
             If Len(Vl(V)) > StrLs Then StrLs = Len(Vl(V))
         Next V
 
-        If Solution And Pass = NPass AndAlso Pass = NPass Then
+        If Solution And Pass = NPass Then
             PrintLine(1, vbCrLf & vbCrLf & "Loadings and descriptive variable information")
             PrintLine(1, Space(StrLs + 13) & "       Dim 1     Dim 2")
             PrintLine(1, "Vn        Variable" & Space(StrLs - 8) & _
@@ -189,15 +179,15 @@ Partial Class Form1
 
         For V = 1 To NVar 'for each variable, calculate the R-squared for this pass and compare to the last pass
             SortNcase(V) = 0
-            iland = 0
+            Nobs = 0
 
             For P = 1 To Nperiods 'Load up the time-periods blank variables have R = 0
                 Xseries(P) = Issue(P, V)
                 ' A zero value counts as missing.
-                If Xseries(P) <> 0 Then iland = iland + 1   'iland = # of observations
+                If Xseries(P) <> 0 Then Nobs = Nobs + 1   'Nobs = # of observations
             Next P
 
-            Ncases(V) = iland 'Count observations
+            Ncases(V) = Nobs 'Count observations
             'Check standard deviations: if too small, skip the correlation
             If Std(V) > 0.001 Then R(Pass, V) = Corr(Nperiods) 'Here is the correlation
             LoadWt(V) = R(1, V) * Ncases(V) 'Loading weighted by cases
@@ -207,15 +197,15 @@ Partial Class Form1
             If Pass = 2 Then lblStatus.Text = "Estimate Dimension 2"
             'Diagnostics and desciptive statistics all passes
             NRtot = NRtot + 1 'Number of variables
-            PropCases = iland / Nperiods 'Propotion of cases per variable
+            PropCases = Nobs / Nperiods 'Propotion of cases per variable
             ' An item present in half the periods with R = 0.6 adds 0.5 * 0.36 = 0.18.
             EValue = EValue + PropCases * R(Pass, V) ^ 2 'Eigenvalue contribus
             TotalVar = TotalVar + PropCases 'Total variation explained
 
-            If iland > 3 Then Delta = Abs(R(Pass, V) - OldR(V))
+            If Nobs > 3 Then Delta = Abs(R(Pass, V) - OldR(V))
             ' Change is weighted by coverage, so an item seen in 10 of 40 periods counts a
             ' quarter.
-            Delta = Delta * (iland / Nperiods) 'weight by observation proportion
+            Delta = Delta * (Nobs / Nperiods) 'weight by observation proportion
             'Update convergence measure
             If Delta > Converge Then
                 Converge = Delta
@@ -249,9 +239,9 @@ Partial Class Form1
                 For V = 1 To NVar
                     If SortNcase(V) = lngX Then
                         strX = Space(StrLs - Vl(V).Length) & Vl(V)
-                        JunkStr = String.Format("{0,5:###} {1,12}{2,5:###}{3,9:##.000}{4,9:##.000}{5,10:#####.000}{6,10:#####.000}", _
+                        LoadLine = String.Format("{0,5:###} {1,12}{2,5:###}{3,9:##.000}{4,9:##.000}{5,10:#####.000}{6,10:#####.000}", _
                             V, strX, Ncases(V), R(1, V), R(2, V), Av1(V), Std1(V))
-                        PrintLine(1, JunkStr)
+                        PrintLine(1, LoadLine)
                     End If
                 Next V
             Next lngX
@@ -268,12 +258,12 @@ Partial Class Form1
             WtStd = StdP1
         End If
 
-        sngNh = fnFrontBack()
+        Reliability = fnFrontBack()
 
         If Not Solution Then 'Display iteration information
-            JunkStr1 = String.Format("{0,4:###}{1,12:#.0000}{2,10:##.000}{3,6:###}{4,12:##.000}{5,7:##.000}{6,7:##.000}", _
-            Iter, Converge, Tola, Tota, sngNh, Alpha1, Alpha)
-            PrintLine(1, JunkStr1)
+            IterLine = String.Format("{0,4:###}{1,12:#.0000}{2,10:##.000}{3,6:###}{4,12:##.000}{5,7:##.000}{6,7:##.000}", _
+            Iter, Converge, Tola, Tota, Reliability, Alpha1, Alpha)
+            PrintLine(1, IterLine)
         End If
         ' Each worsening doubles the tolerance, e.g. 0.001 to 0.002, which lets a wandering run
         ' still stop before 100 iterations.
@@ -308,7 +298,7 @@ Partial Class Form1
     End Sub 'logOutput
 
     Sub DyadRatios()
-        Static DerivedMetricRead As Boolean
+        Static CountsDone As Boolean
         Dim D As Single
         Dim Mean As Single
         Dim SStq As Single
@@ -423,7 +413,7 @@ Partial Class Form1
 
         ' Static flag, so the counts come from Issue as it stands on the first call, before
         ' Residualize rewrites it.
-        If DerivedMetricRead = False Then 'Set up for output
+        If CountsDone = False Then 'Set up for output
             ReDim NTotItems(Nperiods)
             ReDim NTotRatios(Nperiods)
 
@@ -442,7 +432,7 @@ Partial Class Form1
                     End If
                 Next V
             Next P
-            DerivedMetricRead = True
+            CountsDone = True
         End If
 
     End Sub 'DyadRatios
