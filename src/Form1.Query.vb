@@ -9,9 +9,9 @@ Partial Friend Class Form1
 		Dim Jop, B, Icol As Short
 		ReDim Keep(Nrecords)
 		ReDim CondTF(2, Nrecords)
-		Dim OpPos, fun, LogRelIndex(10) As Short
+		Dim OpPos, ValueStart, LogRelIndex(10) As Short
 		Dim CondOp(6) As String
-		Dim CHolder As String = ""
+		Dim ColName As String = ""
 		' Two-character operators are tried first so that "<=" is not read as "<" with a value
 		' starting with "=".
 		CondOp(1) = "<>"
@@ -20,7 +20,7 @@ Partial Friend Class Form1
 		CondOp(4) = "="
 		CondOp(5) = "<"
 		CondOp(6) = ">"
-		Dim Crlf As String = Chr(13) & Chr(10)
+		Dim Crlf As String = vbCrLf
 		Dim QBuild As String = "Column Names:"
 		Dim StartCol, EndCol As Short
 		If FileType = 2 Then
@@ -42,7 +42,7 @@ Partial Friend Class Form1
 		If X = "" Then Exit Sub
 		Dim TempString As String = X 'save unedited copy for subsequent reporting
 		Dim TempLength, SavePoint As Short
-		Dim Depth, Pos, NeedChar, NeedChar2 As Short
+		Dim Depth, Pos, Operand1, Operand2 As Short
 		Dim NUnions, NotFound, N, OpLen As Short
 		ReversePolish(X, TempLength)
 		Dim LogRelLast(TempLength), Operate(TempLength) As Short
@@ -62,7 +62,7 @@ Partial Friend Class Form1
 		Next I
 		ReDim CondVar(B)
 		For Jop = 1 To B
-			fun = 0
+			ValueStart = 0
 			CondString(Jop) = Rpolish(Ops(Jop))
 			NotFound = 1
 			N = 1
@@ -72,11 +72,11 @@ Partial Friend Class Form1
 				OpPos = InStr(CondString(Jop), CondOp(N))
 				If OpPos > 0 Then
 					CondRelIndex(Jop) = N
-					CHolder = Trim(funLeft(CondString(Jop), OpPos - 1))
-					' fun is the zero-based start of the value; for "TOPIC<=10", OpPos is 6 and
-					' OpLen is 2, so fun is 7 and the value is "10".
-					fun = OpPos + OpLen - 1
-					CondValue(Jop) = Trim(CondString(Jop).Substring(fun, CondString(Jop).Length - (fun)))
+					ColName = Trim(funLeft(CondString(Jop), OpPos - 1))
+					' ValueStart is the zero-based start of the value; for "TOPIC<=10", OpPos is 6 and
+					' OpLen is 2, so ValueStart is 7 and the value is "10".
+					ValueStart = OpPos + OpLen - 1
+					CondValue(Jop) = Trim(CondString(Jop).Substring(ValueStart, CondString(Jop).Length - (ValueStart)))
 					NotFound = 0
 					Exit Do
 				End If
@@ -87,13 +87,13 @@ Partial Friend Class Form1
 				Exit Sub
 			End If
 			For L = StartCol To EndCol
-				If UCase(ColLabel(L)) = UCase(CHolder) Then
+				If UCase(ColLabel(L)) = UCase(ColName) Then
 					CondVar(Jop) = L
 					Exit For
 				End If
 			Next L
 			If L > EndCol Then
-				MsgBox("Column " & CHolder & " not found")
+				MsgBox("Column " & ColName & " not found")
 				Exit Sub
 			End If
 			If Not IsNumeric(CondValue(Jop)) Then
@@ -152,15 +152,15 @@ Partial Friend Class Form1
 					Stack(Depth) = Pos
 				Next Pos
 				SavePoint = LogRelLast(N)
-				NeedChar = Stack(Depth - 1)
-				NeedChar2 = Stack(Depth)
+				Operand1 = Stack(Depth - 1)
+				Operand2 = Stack(Depth)
 				Depth = Depth - 1
 				Stack(Depth) = LogRelLast(N)
 				' AND is the product of 0/1 results; OR is their sum capped at 1.
 				If Rpolish(LogRelLast(N)) = "&" Then
-					Operate(LogRelLast(N)) = Operate(NeedChar) * Operate(NeedChar2)
+					Operate(LogRelLast(N)) = Operate(Operand1) * Operate(Operand2)
 				Else
-					Operate(LogRelLast(N)) = Operate(NeedChar) + Operate(NeedChar2)
+					Operate(LogRelLast(N)) = Operate(Operand1) + Operate(Operand2)
 					If Operate(LogRelLast(N)) > 1 Then Operate(LogRelLast(N)) = 1
 				End If
 			Next N
@@ -199,9 +199,9 @@ Partial Friend Class Form1
 		'This sub returns an expression in its reverse Polish form
 		
 		Dim BoolAnd, BoolOr As Short
-		Dim Test, AndHold, OrHold As String
+		Dim Test, LeftPart, RightPart As String
 		Dim I, J, K, L, B As Short
-		Dim FirstLen, FinalPos, II, IIII, IIIII As Short
+		Dim FirstLen, FinalPos, FrontLen, TailLen, Answer As Short
 		Dim frontQ As String
 		Dim Lri(120) As String
 		Dim QCopy(120), Unit(120) As String
@@ -214,16 +214,16 @@ Partial Friend Class Form1
 		' the spaces left around the symbol are removed below.
 		BoolAnd = InStr(Xpr, " and ")
 		Do While BoolAnd > 0
-			AndHold = Xpr.Substring(0, BoolAnd)
-			OrHold = Xpr.Substring(BoolAnd + 3, Xpr.Length - BoolAnd - 3)
-			Xpr = AndHold & "&" & OrHold
+			LeftPart = Xpr.Substring(0, BoolAnd)
+			RightPart = Xpr.Substring(BoolAnd + 3, Xpr.Length - BoolAnd - 3)
+			Xpr = LeftPart & "&" & RightPart
 			BoolAnd = InStr(Xpr, " and ")
 		Loop 
 		BoolOr = InStr(Xpr, " or ")
 		Do While BoolOr > 0
-			AndHold = Xpr.Substring(0, BoolOr)
-			OrHold = Xpr.Substring(BoolOr + 2, Xpr.Length - BoolOr - 2)
-			Xpr = AndHold & "|" & OrHold
+			LeftPart = Xpr.Substring(0, BoolOr)
+			RightPart = Xpr.Substring(BoolOr + 2, Xpr.Length - BoolOr - 2)
+			Xpr = LeftPart & "|" & RightPart
 			BoolOr = InStr(Xpr, " or ")
 		Loop 
 		Dim LeftP As String = "("
@@ -293,16 +293,16 @@ Partial Friend Class Form1
 				Else
 					FrontXpr = frontQ
 				End If
-				II = Len(FrontXpr)
-				IIII = FirstLen - FinalPos
-				If IIII > 0 Then
-					FrontXpr = FrontXpr & Xpr.Substring(Xpr.Length - IIII, IIII)
+				FrontLen = Len(FrontXpr)
+				TailLen = FirstLen - FinalPos
+				If TailLen > 0 Then
+					FrontXpr = FrontXpr & Xpr.Substring(Xpr.Length - TailLen, TailLen)
 				Else
 					Xpr = FrontXpr
 					Exit Do
 				End If
 				Xpr = FrontXpr
-				J = II + 1
+				J = FrontLen + 1
 				GoTo NextPass
 ConstIt:
 			Next I
@@ -414,7 +414,7 @@ NextIteration:
 				If K > TempLength Then
 					' End stops the whole application, not just this sub.
 					Prompt = "The expression {" & Xpr & "} cannot be evaluated.  Results will not be reliable."
-					IIIII = MsgBox(Prompt, MsgBoxStyle.OkOnly, "Expression Evaluation in ReversePolish")
+					Answer = MsgBox(Prompt, MsgBoxStyle.OkOnly, "Expression Evaluation in ReversePolish")
 					End
 				End If
 				' Operators pop while their OpType is at least the incoming one. Since | (7) ranks
