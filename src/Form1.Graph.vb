@@ -17,8 +17,8 @@ Partial Friend Class Form1
 		Dim YRange As Single
 		Dim TotalMood As Single
 		Dim AvgMood As Single
-		Dim Hiunval, Loval As Single
-		Dim OVlap, FirstPeriod, LastPeriod As Short
+		Dim LowVal, HighVal As Single
+		Dim PrevPeriod, FirstPeriod, LastPeriod As Short
 		Dim Stepadd As Short
 		Dim TicsDone, DescDone As Boolean
 		Dim FontLen As Short
@@ -35,18 +35,17 @@ Partial Friend Class Form1
 			TotalMood = TotalMood + Mood(Fb, P)
 		Next P
 		AvgMood = TotalMood / Nperiods
-		' Scale is fixed once from series 1 and reused on later calls. Despite their names,
-		' Hiunval ends as the lowest value and Loval as the highest.
+		' Scale is fixed once from series 1 and reused on later calls.
 		If MMKnown = 0 Then
-			Hiunval = Mood(1, 1)
-			Loval = Hiunval
+			LowVal = Mood(1, 1)
+			HighVal = LowVal
 			For P = 2 To Nperiods
-				If Mood(1, P) < Hiunval Then Hiunval = Mood(1, P)
-				If Mood(1, P) > Loval Then Loval = Mood(1, P)
+				If Mood(1, P) < LowVal Then LowVal = Mood(1, P)
+				If Mood(1, P) > HighVal Then HighVal = Mood(1, P)
 			Next P
 			' Mx is the larger distance from 100, e.g. values 80..130 give Mx = 30, MaxM = 105.
-			Mx = Loval - 100
-			If Mx < 100 - Hiunval Then Mx = 100 - Hiunval
+			Mx = HighVal - 100
+			If Mx < 100 - LowVal Then Mx = 100 - LowVal
 			MaxM = 3.5 * Mx
 			MMKnown = 1
 		End If
@@ -103,7 +102,7 @@ Partial Friend Class Form1
 			End Using
 		End Using
 		If AggInterval <> "d" Then
-			OVlap = 0
+			PrevPeriod = 0
 			FontLen = 10
 			TicsDone = False
 			DescDone = False
@@ -113,7 +112,7 @@ Partial Friend Class Form1
 			For P = 1 To Nperiods
 				NewPeriod = Period(P)
 				' Labels only where the period differs from the previous point's.
-				If NewPeriod <> OVlap Then
+				If NewPeriod <> PrevPeriod Then
 					TicsDone = False
 					Using gr As Graphics = Me.CreateGraphics()
 						Dim XAxisDRPoint As New PointF(P * Xscale + Area1Left + HBorder - 15, Area1Top + Area1Height + 15)
@@ -150,7 +149,7 @@ Partial Friend Class Form1
 						End If
 					End Using
 				End If
-				OVlap = NewPeriod
+				PrevPeriod = NewPeriod
 			Next P
 			fntFont.Dispose()
 			drawBrush.Dispose()
